@@ -471,7 +471,7 @@ Module GlobalData
 
         strSel = strSel & " MSP_WEB_WORK w,MSP_WEB_RESOURCES r, MSP_WEB_ASSIGNMENTS a,MSP_WEB_PROJECTS p where  a.WPROJ_ID = p.WPROJ_ID and   a.WASSN_ID = w.WASSN_ID and   r.WRES_ID = a.WRES_ID and WASSN_DELETED_IN_PROJ=0 and p.PROJ_ID= " & DBUniqeID
         strSel = strSel & " and   w.WWORK_TYPE <>0 and   ('" & start.Year & IIf(start.Month < 10, "0" & start.Month, CStr(start.Month)) & IIf(start.Day < 10, "0" & start.Day, CStr(start.Day)) & "' <= WWORK_FINISH or '" & finish.Year & IIf(finish.Month < 10, "0" & finish.Month, CStr(finish.Month)) & IIf(finish.Day < 10, "0" & finish.Day, CStr(finish.Day)) & "'>= WWORK_START) "
-        If TaskUIID > 0 Then strSel = strSel & " and Task_ID=" & TaskUIID
+        If TaskUIID > 0 Then strSel = strSel & " and task_UID=" & TaskUIID
         If RES_UIID > 0 Then strSel = strSel & " and RES_EUID=" & RES_UIID
         strSel = strSel & " order by   WWORK_START"
         Return strSel

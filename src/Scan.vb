@@ -1615,7 +1615,7 @@ Public Class Scan
             Dim sqlstring As String
             ' The query is bounded by the task's start and finish, not the assignment's, and keyed
             ' by the task's UniqueID looked up from the position in selectedUID.
-            sqlstring = GlobalData.getTimephasedatainMSP(strin, CType(DatabaseProjectUniqueID, Integer), (GlobalData.objmsp.CurrProject.ActiveProject.Tasks(selectedUID).UniqueID), curAssignment.ResourceUniqueID, CDate(curtask.Start), CDate(curtask.Finish))
+            sqlstring = GlobalData.getTimephasedatainMSP(strin, CType(DatabaseProjectUniqueID, Integer), (GlobalData.objmsp.CurrProject.ActiveProject.Tasks(selectedUID).UniqueID), curAssignment.ResourceID, CDate(curtask.Start), CDate(curtask.Finish))
 
             projM = GlobalData.GetDataTable(sqlstring, "scan", "scan")
 

@@ -277,7 +277,7 @@ Public Class Tools
             lblPublished.Text = prjName.Substring(prjName.LastIndexOf("."), prjName.Length - txtRename.Text.Length)
 
         Catch ex As Exception
-            MsgBox("Could not load project name", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error")
+            MsgBox("Could not load project name", MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, "Error")
         End Try
     End Sub
 
@@ -359,7 +359,7 @@ Public Class Tools
         Catch ae As ApplicationException
             MsgBox(ae.Message, MsgBoxStyle.Exclamation, "Error")
         Catch ex As Exception
-            MsgBox("Could not rename project name", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error")
+            MsgBox("Could not rename project name", MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, "Error")
         End Try
     End Sub
 End Class

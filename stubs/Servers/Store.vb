@@ -15,19 +15,16 @@ Namespace StandIn
             DatabaseName = database
         End Sub
 
-        ''' <summary>Makes the store anew from schema.sql (beside the exe), with {USER} as this login.</summary>
+        ''' <summary>Makes the store anew from schema.sql (beside the exe), with {USER} as this login.
+        ''' The tables are dropped and made again in the same file, so open connections see the new data.</summary>
         Public Sub Reset()
-            SqliteConnection.ClearAllPools()
-            For Each suffix As String In New String() {"", "-wal", "-shm", "-journal"}
-                If File.Exists(storeFile & suffix) Then File.Delete(storeFile & suffix)
-            Next
             Dim schema As String = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(Store).Assembly.Location), "schema.sql"))
             schema = schema.Replace("{USER}", Environment.UserName)
-            Using cn As SqliteConnection = Open()
-                Using cmd As New SqliteCommand(schema, cn)
-                    cmd.ExecuteNonQuery()
-                End Using
-            End Using
+            Dim drop As String = ""
+            For Each row As DataRow In Table("SELECT name FROM sqlite_master WHERE type = 'table'").Rows
+                drop &= "DROP TABLE [" & CStr(row(0)) & "];"
+            Next
+            Execute(drop & schema)
         End Sub
 
         ''' <summary>A new open connection to the store; the caller disposes it.</summary>
