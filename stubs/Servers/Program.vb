@@ -28,10 +28,16 @@ Namespace StandIn
             Store.Configure(options.StorePath, options.DatabaseName)
             If Not options.Keep OrElse Not File.Exists(options.StorePath) Then Store.Reset()
             Directory.CreateDirectory(options.OutboxPath)
-            tds = New TdsServer(options.SqlPort)
-            tds.Start()
+            StartSql(options.SqlPort)
             web = New WebServer(options)
             web.Start()
+        End Sub
+
+        ''' <summary>Starts the SQL listener, unless it runs.</summary>
+        Public Sub StartSql(ByVal port As Integer)
+            If tds IsNot Nothing Then Exit Sub
+            tds = New TdsServer(port)
+            tds.Start()
         End Sub
 
         ''' <summary>Stops the SQL listener alone, so the database is out of reach.</summary>

@@ -15,10 +15,10 @@ Namespace StandIn
             DatabaseName = database
         End Sub
 
-        ''' <summary>Makes the store anew from schema.sql (beside the exe), with {USER} as this login.
+        ''' <summary>Makes the store anew from schema.sql (beside the program), with {USER} as this login.
         ''' The tables are dropped and made again in the same file, so open connections see the new data.</summary>
         Public Sub Reset()
-            Dim schema As String = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(Store).Assembly.Location), "schema.sql"))
+            Dim schema As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema.sql"))
             schema = schema.Replace("{USER}", Environment.UserName)
             Dim drop As String = ""
             For Each row As DataRow In Table("SELECT name FROM sqlite_master WHERE type = 'table'").Rows
@@ -29,9 +29,9 @@ Namespace StandIn
 
         ''' <summary>A new open connection to the store; the caller disposes it.</summary>
         Public Function Open() As SqliteConnection
-            Dim cn As New SqliteConnection("Data Source=" & storeFile & ";Version=3;Pooling=False")
+            Dim cn As New SqliteConnection("Data Source=" & storeFile & ";Version=3;Pooling=False;Journal Mode=WAL")
             cn.Open()
-            Using cmd As New SqliteCommand("PRAGMA journal_mode=WAL; PRAGMA busy_timeout=5000;", cn)
+            Using cmd As New SqliteCommand("PRAGMA busy_timeout=5000;", cn)
                 cmd.ExecuteNonQuery()
             End Using
             Return cn
