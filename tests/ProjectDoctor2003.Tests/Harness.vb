@@ -16,7 +16,7 @@ Imports Xunit
 Friend Module Harness
     Public Const SqlPort As Integer = 14339
     Public Const HttpPort As Integer = 8389
-    Public ReadOnly Outbox As String = Path.Combine(Path.GetTempPath(), "msp-doctor-tests-outbox")
+    Public ReadOnly Outbox As String = Path.Combine(Path.GetTempPath(), "msp-doctor-tests-outbox-" & SqlPort)
     Public Host As AddInManager
     Public Options As ServerOptions
     Private started As Boolean
@@ -27,7 +27,7 @@ Friend Module Harness
             ' The host config is read before any web service call empties it (see HostConfig).
             Dim hostSettings As Integer = HostConfig.AppSettings.Count
             Options = New ServerOptions With {.SqlPort = SqlPort, .HttpPort = HttpPort, .OutboxPath = Outbox,
-                                              .StorePath = Path.Combine(Path.GetTempPath(), "msp-doctor-tests.db")}
+                                              .StorePath = Path.Combine(Path.GetTempPath(), "msp-doctor-tests-" & SqlPort & ".db")}
             StandIn.Program.Start(Options)
             started = True
         End If
