@@ -38,7 +38,13 @@ Friend Module Harness
             File.Delete(mail)
         Next
         Gui.Reset()
-        settings.Reset()
+        ' The defaults come back by dropping the tests' user.config (Mono's Reset empties strings);
+        ' ScanFilter is set since Mono saves a string default it never set as an empty value.
+        For Each userConfig As String In Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "user.config", SearchOption.AllDirectories)
+            If userConfig.Contains("ProjectDoctor2003.Tests") Then File.Delete(userConfig)
+        Next
+        settings.Reload()
+        settings.ScanFilter = "1111"
         settings.MachineName = "127.0.0.1," & SqlPort
         settings.DatabaseName = "ProjectServer"
         settings.DbUserName = "MsprojectServerUser"
@@ -116,6 +122,22 @@ Friend Module Harness
         Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Return target.GetType().GetMethod(name, flags).Invoke(target, args)
     End Function
+
+    ''' <summary>Clicks a grid cell with the mouse, as the user does.</summary>
+    Public Sub ClickCell(ByVal grid As C1.Win.C1FlexGrid.C1FlexGrid, ByVal row As Integer, ByVal col As Integer)
+        Gui.Run(Sub()
+                    For y As Integer = 0 To grid.Height - 1
+                        For x As Integer = 0 To grid.Width - 1 Step 4
+                            Dim hit = grid.HitTest(x, y)
+                            If hit.Row = row AndAlso hit.Col = col Then
+                                CallPrivate(grid, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+                                Exit Sub
+                            End If
+                        Next
+                    Next
+                    Throw New ArgumentException("The cell " & row & "," & col & " is not on screen.")
+                End Sub)
+    End Sub
 
     ''' <summary>A private field of the add-in's code.</summary>
     Public Function Field(ByVal target As Object, ByVal name As String) As Object
