@@ -72,7 +72,9 @@ Public Class OpenSmart
 
                 If OpenConnection() = True Then
                     PMDATA = GetDataTable(getAllPM, "", "readLoad")
-                    PM = GetDataTable(getPM(CInt(objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID)), "", "Tools")
+                    If Not IsNothing(objmsp.CurrProject.ActiveProject) Then
+                        PM = GetDataTable(getPM(CInt(objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID)), "", "Tools")
+                    End If
                     BConnected = True
                 Else
                     MsgBox("I order to use the system it must be connected to Project database server.")
@@ -120,6 +122,8 @@ Public Class OpenSmart
             Exit Sub
         End If
         Me.Text = "Open Project from ProjectServer"
+        ' The filters below read it, so "All" is chosen before the list is first filtered.
+        CheckedOut.SelectedIndex = 0
         If My.Settings.PDSSetting Then
             allprojects = getPDSProjectList()
 
@@ -148,7 +152,6 @@ Public Class OpenSmart
 
         End If
 
-        CheckedOut.SelectedIndex = 0
         ' Set last so the project-server warnings in the pmList and radio button handlers stay
         ' silent while the form loads.
         iLoaded = True

@@ -145,6 +145,8 @@ Public Class Scan
             End If
             Me.Cursor = Cursors.WaitCursor
             Me.SplitContainer1.Panel2Collapsed = True
+            ' .NET shows the other panel when one collapses; Mono's SplitContainer needs telling.
+            Me.SplitContainer1.Panel1Collapsed = False
 
             ProgressBar1.Visible = False
 
@@ -1372,6 +1374,7 @@ Public Class Scan
     ''' </summary>
     Private Sub ScanDetail()
         Me.SplitContainer1.Panel1Collapsed = True
+        Me.SplitContainer1.Panel2Collapsed = False
 
         ProgressBar1.Visible = True
         Try
@@ -1818,10 +1821,12 @@ end1:
 
     Private Sub PictureBox2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox2.Click
         Me.SplitContainer1.Panel2Collapsed = True
+        Me.SplitContainer1.Panel1Collapsed = False
     End Sub
 
     Private Sub PictureBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox1.Click
         Me.SplitContainer1.Panel1Collapsed = True
+        Me.SplitContainer1.Panel2Collapsed = False
     End Sub
 
     Private Sub Cancel_Button_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click

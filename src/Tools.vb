@@ -21,6 +21,7 @@ Public Class Tools
         Try
 
             Dim dr As DataRow()
+            If My.Settings.PDSSetting Then Exit Sub
             If OpenConnection() Then
                 If My.Settings.PDSSetting = False Then
                     allprojects = GetDataTable(getProjectList, "", "")

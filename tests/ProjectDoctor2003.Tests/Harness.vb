@@ -32,6 +32,7 @@ Friend Module Harness
             started = True
         End If
         StandIn.Program.StartSql(SqlPort)
+        System.Data.SqlClient.SqlConnection.ClearAllPools()
         Options.LatestVersion = "1.0.0.5"
         Store.Reset()
         For Each mail As String In Directory.GetFiles(Outbox)
