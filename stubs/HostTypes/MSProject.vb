@@ -328,32 +328,6 @@ Namespace Microsoft.Office.Interop.MSProject
             res.Detach()
             touched = True
         End Sub
-
-        Friend Function NextTaskUniqueId() As Integer
-            Dim highest As Integer = 0
-            For Each tsk As Task In tasksValue.ToArray()
-                highest = Math.Max(highest, tsk.UniqueID)
-            Next
-            Return highest + 1
-        End Function
-
-        Friend Function NextResourceUniqueId() As Integer
-            Dim highest As Integer = 0
-            For Each res As Resource In resourcesValue.ToArray()
-                highest = Math.Max(highest, res.UniqueID)
-            Next
-            Return highest + 1
-        End Function
-
-        Friend Function NextAssignmentUniqueId() As Integer
-            Dim highest As Integer = 0
-            For Each tsk As Task In tasksValue.ToArray()
-                For Each asg As Assignment In tsk.Assignments.ToArray()
-                    highest = Math.Max(highest, asg.UniqueID)
-                Next
-            Next
-            Return highest + 1
-        End Function
     End Class
 
     ''' <summary>A plan's tasks in plan order, numbered from 1.</summary>
@@ -387,18 +361,6 @@ Namespace Microsoft.Office.Interop.MSProject
                 Return items(position - 1)
             End Get
         End Property
-
-        ''' <summary>Adds a task at the end (or before the 1-based position Before).</summary>
-        Public Function Add(Optional ByVal Name As Object = Nothing, Optional ByVal Before As Object = Nothing) As Task
-            Dim tsk As New Task(owner, owner.NextTaskUniqueId(), If(HostArgs.Given(Name), CStr(Name), ""), False, False, owner.StartDate, owner.StartDate.Date.AddHours(17))
-            If HostArgs.Given(Before) Then
-                items.Insert(Math.Max(0, Math.Min(items.Count, Convert.ToInt32(Before) - 1)), tsk)
-            Else
-                items.Add(tsk)
-            End If
-            owner.Touch()
-            Return tsk
-        End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return items.ToArray().GetEnumerator()
@@ -564,18 +526,6 @@ Namespace Microsoft.Office.Interop.MSProject
                 Return items(position - 1)
             End Get
         End Property
-
-        ''' <summary>Assigns the resource with ID ResourceID (its row in the plan's Resources) to this task.</summary>
-        Public Function Add(Optional ByVal TaskID As Object = Nothing, Optional ByVal ResourceID As Object = Nothing, Optional ByVal Units As Object = Nothing) As Assignment
-            Dim plan As Project = owner.Project
-            If plan Is Nothing Then Throw New InvalidOperationException("The task was deleted.")
-            If Not HostArgs.Given(ResourceID) Then Throw New ArgumentException("Assignments.Add needs a ResourceID.")
-            Dim res As Resource = plan.Resources(ResourceID)
-            Dim asg As New Assignment(owner, res, plan.NextAssignmentUniqueId(), owner.StartDate, owner.FinishDate)
-            items.Add(asg)
-            plan.Touch()
-            Return asg
-        End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return items.ToArray().GetEnumerator()
@@ -928,18 +878,6 @@ Namespace Microsoft.Office.Interop.MSProject
                 Return items(position - 1)
             End Get
         End Property
-
-        ''' <summary>Adds a resource at the end of the sheet.</summary>
-        Public Function Add(Optional ByVal Name As Object = Nothing, Optional ByVal Before As Object = Nothing) As Resource
-            Dim res As New Resource(owner, owner.NextResourceUniqueId(), If(HostArgs.Given(Name), CStr(Name), ""), 0)
-            If HostArgs.Given(Before) Then
-                items.Insert(Math.Max(0, Math.Min(items.Count, Convert.ToInt32(Before) - 1)), res)
-            Else
-                items.Add(res)
-            End If
-            owner.Touch()
-            Return res
-        End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return items.ToArray().GetEnumerator()
