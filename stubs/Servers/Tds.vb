@@ -2,7 +2,7 @@
 ' PRELOGIN (no encryption, no MARS) and LOGIN7 (logins from table SQL_LOGINS), and runs SQL
 ' batches, sp_executesql calls and transaction requests on the connection's own SQLite connection
 ' to the store (see SqlDialect for the T-SQL it rewrites). Every result is what SQLite returns.
-' Field layouts follow MS-TDS. Set STANDIN_TDS_TRACE=1 to print each statement on stderr.
+' Field layouts follow MS-TDS.
 Imports System.Globalization
 Imports System.IO
 Imports System.Net
@@ -94,7 +94,6 @@ Namespace StandIn
 
         ' SQL_Latin1_General_CP1_CI_AS: LCID 1033, case-insensitive, sort order 52.
         Private Shared ReadOnly Collation() As Byte = {&H9, &H4, &HD0, &H0, &H34}
-        Private Shared ReadOnly Trace As Boolean = Environment.GetEnvironmentVariable("STANDIN_TDS_TRACE") = "1"
         Private Shared lastTransaction As Long = 0
 
         Private Enum Kind
@@ -124,7 +123,6 @@ Namespace StandIn
                     Dim type As Byte, status As Byte
                     Dim message() As Byte = ReadMessage(type, status)
                     If message Is Nothing Then Exit Do
-                    If Trace Then Console.Error.WriteLine("TDS stand-in [" & spid & "]: packet type " & type & ", status " & status)
                     ' RESETCONNECTION: a pooled connection taken again; a transaction left open goes.
                     If (status And &H8) <> 0 AndAlso transaction <> 0 Then EndTransaction(False, Nothing)
                     Dim w As New TokenWriter
@@ -267,7 +265,6 @@ Namespace StandIn
             Dim password As String = LoginText(m, 44, True)
             Dim database As String = LoginText(m, 68, False)
             If database.Length = 0 Then database = Store.DatabaseName
-            If Trace Then Console.Error.WriteLine("TDS stand-in [" & spid & "]: login " & user & " to " & database & ", TDS 0x" & BitConverter.ToInt32(m, 4).ToString("X8") & ", packet size " & requestedSize & If(extension, ", with FEATUREEXT", ""))
 
             Dim failed As String = "Login failed for user '" & user & "'."
             Dim known As Object
@@ -437,7 +434,6 @@ Namespace StandIn
             If statements.Count = 0 AndAlso Not inProc Then Done(w, token, 0, 0, 0)
             For i As Integer = 0 To statements.Count - 1
                 Dim more As Integer = If(inProc OrElse i < statements.Count - 1, DoneMore, 0)
-                If Trace Then Console.Error.WriteLine("TDS stand-in [" & spid & "]: " & statements(i))
                 Try
                     Using cmd As New SqliteCommand(statements(i), db)
                         If parameters IsNot Nothing Then
