@@ -233,8 +233,8 @@ Namespace Microsoft.Office.Interop.MSProject
             FinishDate = finish
             [ReadOnly] = isReadOnly
             isBlankPlan = isBlank
-            tasksValue = New Tasks(Me)
-            resourcesValue = New Resources(Me)
+            tasksValue = New Tasks()
+            resourcesValue = New Resources()
         End Sub
 
         Friend Shared Function Blank(ByVal app As Application, ByVal name As String) As Project
@@ -330,16 +330,11 @@ Namespace Microsoft.Office.Interop.MSProject
         End Sub
     End Class
 
-    ''' <summary>A plan's tasks in plan order, numbered from 1.</summary>
-    Public Class Tasks
+    ''' <summary>A plan's numbered list (its tasks, a task's assignments, its resources), from 1.</summary>
+    Public MustInherit Class PlanItems(Of T)
         Implements IEnumerable
 
-        Private ReadOnly owner As Project
-        Private ReadOnly items As New List(Of Task)
-
-        Friend Sub New(ByVal owner As Project)
-            Me.owner = owner
-        End Sub
+        Private ReadOnly items As New List(Of T)
 
         Public ReadOnly Property Count As Integer
             Get
@@ -347,17 +342,11 @@ Namespace Microsoft.Office.Interop.MSProject
             End Get
         End Property
 
-        ''' <summary>A task by its position (its ID), or by its name.</summary>
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Task
+        ''' <summary>An item by its 1-based position (a task's or resource's ID).</summary>
+        Default Public ReadOnly Property Item(ByVal Index As Object) As T
             Get
-                If TypeOf Index Is String AndAlso Not IsNumeric(Index) Then
-                    For Each tsk As Task In items
-                        If String.Equals(tsk.Name, CStr(Index), StringComparison.OrdinalIgnoreCase) Then Return tsk
-                    Next
-                    Throw New ArgumentException("There is no task named '" & CStr(Index) & "'.")
-                End If
                 Dim position As Integer = Convert.ToInt32(Index)
-                If position < 1 OrElse position > items.Count Then Throw New ArgumentOutOfRangeException("Index", "There is no task " & position & " (the plan has " & items.Count & ").")
+                If position < 1 OrElse position > items.Count Then Throw New ArgumentOutOfRangeException("Index", "There is no item " & position & " (there are " & items.Count & ").")
                 Return items(position - 1)
             End Get
         End Property
@@ -366,21 +355,26 @@ Namespace Microsoft.Office.Interop.MSProject
             Return items.ToArray().GetEnumerator()
         End Function
 
-        Friend Sub AddLoaded(ByVal tsk As Task)
-            items.Add(tsk)
+        Friend Sub AddLoaded(ByVal value As T)
+            items.Add(value)
         End Sub
 
-        Friend Function PositionOf(ByVal tsk As Task) As Integer
-            Return items.IndexOf(tsk) + 1
+        Friend Function PositionOf(ByVal value As T) As Integer
+            Return items.IndexOf(value) + 1
         End Function
 
-        Friend Sub RemoveItem(ByVal tsk As Task)
-            items.Remove(tsk)
+        Friend Sub RemoveItem(ByVal value As T)
+            items.Remove(value)
         End Sub
 
-        Friend Function ToArray() As Task()
+        Friend Function ToArray() As T()
             Return items.ToArray()
         End Function
+    End Class
+
+    ''' <summary>A plan's tasks in plan order.</summary>
+    Public Class Tasks
+        Inherits PlanItems(Of Task)
     End Class
 
     ''' <summary>One task. Its actual work fields are the sums of its assignments' fields.</summary>
@@ -396,7 +390,7 @@ Namespace Microsoft.Office.Interop.MSProject
             Me.Milestone = milestone
             StartDate = start
             FinishDate = finish
-            assignmentsValue = New Assignments(Me)
+            assignmentsValue = New Assignments()
         End Sub
 
         ''' <summary>The plan the task is in; Nothing once deleted.</summary>
@@ -503,45 +497,7 @@ Namespace Microsoft.Office.Interop.MSProject
 
     ''' <summary>A task's assignments.</summary>
     Public Class Assignments
-        Implements IEnumerable
-
-        Private ReadOnly owner As Task
-        Private ReadOnly items As New List(Of Assignment)
-
-        Friend Sub New(ByVal owner As Task)
-            Me.owner = owner
-        End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return items.Count
-            End Get
-        End Property
-
-        ''' <summary>An assignment by its 1-based position in the task.</summary>
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Assignment
-            Get
-                Dim position As Integer = Convert.ToInt32(Index)
-                If position < 1 OrElse position > items.Count Then Throw New ArgumentOutOfRangeException("Index", "There is no assignment " & position & " (the task has " & items.Count & ").")
-                Return items(position - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return items.ToArray().GetEnumerator()
-        End Function
-
-        Friend Sub AddLoaded(ByVal asg As Assignment)
-            items.Add(asg)
-        End Sub
-
-        Friend Sub RemoveItem(ByVal asg As Assignment)
-            items.Remove(asg)
-        End Sub
-
-        Friend Function ToArray() As Assignment()
-            Return items.ToArray()
-        End Function
+        Inherits PlanItems(Of Assignment)
     End Class
 
     ''' <summary>
@@ -847,60 +803,12 @@ Namespace Microsoft.Office.Interop.MSProject
         End Property
     End Class
 
-    ''' <summary>A plan's resource sheet, numbered from 1.</summary>
+    ''' <summary>A plan's resource sheet.</summary>
     Public Class Resources
-        Implements IEnumerable
-
-        Private ReadOnly owner As Project
-        Private ReadOnly items As New List(Of Resource)
-
-        Friend Sub New(ByVal owner As Project)
-            Me.owner = owner
-        End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return items.Count
-            End Get
-        End Property
-
-        ''' <summary>A resource by its position (its ID), or by its name.</summary>
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Resource
-            Get
-                If TypeOf Index Is String AndAlso Not IsNumeric(Index) Then
-                    For Each res As Resource In items
-                        If String.Equals(res.Name, CStr(Index), StringComparison.OrdinalIgnoreCase) Then Return res
-                    Next
-                    Throw New ArgumentException("There is no resource named '" & CStr(Index) & "'.")
-                End If
-                Dim position As Integer = Convert.ToInt32(Index)
-                If position < 1 OrElse position > items.Count Then Throw New ArgumentOutOfRangeException("Index", "There is no resource " & position & " (the plan has " & items.Count & ").")
-                Return items(position - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return items.ToArray().GetEnumerator()
-        End Function
-
-        Friend Sub AddLoaded(ByVal res As Resource)
-            items.Add(res)
-        End Sub
-
-        Friend Function PositionOf(ByVal res As Resource) As Integer
-            Return items.IndexOf(res) + 1
-        End Function
-
-        Friend Sub RemoveItem(ByVal res As Resource)
-            items.Remove(res)
-        End Sub
-
-        Friend Function ToArray() As Resource()
-            Return items.ToArray()
-        End Function
+        Inherits PlanItems(Of Resource)
 
         Friend Function ByUniqueId(ByVal uniqueId As Integer) As Resource
-            For Each res As Resource In items
+            For Each res As Resource In ToArray()
                 If res.UniqueID = uniqueId Then Return res
             Next
             Return Nothing
