@@ -39,13 +39,15 @@ Friend Module Harness
             File.Delete(mail)
         Next
         Gui.Reset()
-        ' The defaults come back by dropping the tests' user.config (Mono's Reset empties strings);
-        ' ScanFilter is set since Mono saves a string default it never set as an empty value.
+        ' The defaults come back by dropping the tests' user.config (Mono's Reset empties strings).
         For Each userConfig As String In Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "user.config", SearchOption.AllDirectories)
             If userConfig.Contains("ProjectDoctor2003.Tests") Then File.Delete(userConfig)
         Next
         settings.Reload()
-        settings.ScanFilter = "1111"
+        ' ScanFilter's default comes from the Project stand-in's config, as for a user; Mono's
+        ' provider looks for it beside the entry program, which the test host does not give.
+        Dim projectConfig = System.Configuration.ConfigurationManager.OpenMappedExeConfiguration(New System.Configuration.ExeConfigurationFileMap With {.ExeConfigFilename = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Project.exe.config")}, System.Configuration.ConfigurationUserLevel.None)
+        settings.ScanFilter = CType(projectConfig.GetSection("applicationSettings/ProjectDoctor2003.My.MySettings"), System.Configuration.ClientSettingsSection).Settings.Get("ScanFilter").Value.ValueXml.InnerText
         settings.MachineName = "127.0.0.1," & SqlPort
         settings.DatabaseName = "ProjectServer"
         settings.DbUserName = "MsprojectServerUser"
