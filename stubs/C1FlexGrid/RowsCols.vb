@@ -4,24 +4,106 @@ Option Strict On
 
 Namespace C1.Win.C1FlexGrid
 
-    Public Class Row
+    ''' <summary>What a row and a column share: their grid, their position and cell merging.</summary>
+    Public MustInherit Class RowCol
         Friend Owner As C1FlexGrid
         Friend IndexValue As Integer
-        Friend Cells As CellData()
-        Private _visible As Boolean = True
         Private _allowMerging As Boolean
 
-        Friend Sub New(ByVal owner As C1FlexGrid, ByVal colCount As Integer)
+        Friend Sub New(ByVal owner As C1FlexGrid)
             Me.Owner = owner
-            ReDim Cells(Math.Max(colCount, 0) - 1)
         End Sub
 
-        ''' <summary>Position of the row in the grid, fixed rows included (-1 once removed).</summary>
+        ''' <summary>Position in the grid, fixed rows or columns included (-1 once removed).</summary>
         Public ReadOnly Property Index() As Integer
             Get
                 Return IndexValue
             End Get
         End Property
+
+        Public Property AllowMerging() As Boolean
+            Get
+                Return _allowMerging
+            End Get
+            Set(ByVal value As Boolean)
+                _allowMerging = value
+                If Owner IsNot Nothing Then Owner.RefreshCells()
+            End Set
+        End Property
+    End Class
+
+    ''' <summary>The grid's rows or columns: how many, how many of them are fixed headers, and each by position.</summary>
+    Public MustInherit Class RowColCollection(Of T As RowCol)
+        Protected ReadOnly _owner As C1FlexGrid
+        Friend ReadOnly List As New List(Of T)
+        Private ReadOnly _kind As String
+        Private _fixed As Integer = 1
+
+        Friend Sub New(ByVal owner As C1FlexGrid, ByVal kind As String)
+            _owner = owner
+            _kind = kind
+        End Sub
+
+        Friend MustOverride Function NewItem() As T
+
+        ''' <summary>After the count changed, before the layout is redone.</summary>
+        Friend Overridable Sub Resized(ByVal count As Integer)
+        End Sub
+
+        ''' <summary>Number of rows or columns, fixed ones included. Growing appends empty ones; shrinking removes them (and their cells) from the end.</summary>
+        Public Property Count() As Integer
+            Get
+                Return List.Count
+            End Get
+            Set(ByVal value As Integer)
+                If value < 0 Then value = 0
+                While List.Count > value
+                    Dim item As T = List(List.Count - 1)
+                    item.Owner = Nothing
+                    item.IndexValue = -1
+                    List.RemoveAt(List.Count - 1)
+                End While
+                While List.Count < value
+                    Dim item As T = NewItem()
+                    item.IndexValue = List.Count
+                    List.Add(item)
+                End While
+                Resized(value)
+                _owner.RefreshLayout()
+            End Set
+        End Property
+
+        ''' <summary>Number of header rows at the top or header columns at the left.</summary>
+        Public Property Fixed() As Integer
+            Get
+                Return _fixed
+            End Get
+            Set(ByVal value As Integer)
+                _fixed = Math.Max(value, 0)
+                If Count < _fixed Then Count = _fixed
+                _owner.RefreshLayout()
+            End Set
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As T
+            Get
+                If index < 0 OrElse index >= List.Count Then
+                    Throw New ArgumentOutOfRangeException("index", index, _kind & " index out of range.")
+                End If
+                Return List(index)
+            End Get
+        End Property
+    End Class
+
+    Public Class Row
+        Inherits RowCol
+        Friend Cells As CellData()
+        Private _visible As Boolean = True
+
+        Friend Sub New(ByVal owner As C1FlexGrid, ByVal colCount As Integer)
+            MyBase.New(owner)
+            ReDim Cells(Math.Max(colCount, 0) - 1)
+        End Sub
 
         ''' <summary>Hidden rows are not painted and take no space.</summary>
         Public Property Visible() As Boolean
@@ -32,16 +114,6 @@ Namespace C1.Win.C1FlexGrid
                 If _visible = value Then Return
                 _visible = value
                 If Owner IsNot Nothing Then Owner.RefreshLayout()
-            End Set
-        End Property
-
-        Public Property AllowMerging() As Boolean
-            Get
-                Return _allowMerging
-            End Get
-            Set(ByVal value As Boolean)
-                _allowMerging = value
-                If Owner IsNot Nothing Then Owner.RefreshCells()
             End Set
         End Property
 
@@ -85,48 +157,16 @@ Namespace C1.Win.C1FlexGrid
     End Class
 
     Public Class RowCollection
-        Private ReadOnly _owner As C1FlexGrid
-        Friend ReadOnly List As New List(Of Row)
-        Private _fixed As Integer = 1
+        Inherits RowColCollection(Of Row)
         Private _defaultSize As Integer = 17
 
         Friend Sub New(ByVal owner As C1FlexGrid)
-            _owner = owner
+            MyBase.New(owner, "Row")
         End Sub
 
-        ''' <summary>Number of rows, fixed ones included. Growing appends empty rows; shrinking removes rows from the end.</summary>
-        Public Property Count() As Integer
-            Get
-                Return List.Count
-            End Get
-            Set(ByVal value As Integer)
-                If value < 0 Then value = 0
-                While List.Count > value
-                    Dim r As Row = List(List.Count - 1)
-                    r.Owner = Nothing
-                    r.IndexValue = -1
-                    List.RemoveAt(List.Count - 1)
-                End While
-                While List.Count < value
-                    Dim r As New Row(_owner, _owner.Cols.Count)
-                    r.IndexValue = List.Count
-                    List.Add(r)
-                End While
-                _owner.RefreshLayout()
-            End Set
-        End Property
-
-        ''' <summary>Number of header rows at the top.</summary>
-        Public Property Fixed() As Integer
-            Get
-                Return _fixed
-            End Get
-            Set(ByVal value As Integer)
-                _fixed = Math.Max(value, 0)
-                If Count < _fixed Then Count = _fixed
-                _owner.RefreshLayout()
-            End Set
-        End Property
+        Friend Overrides Function NewItem() As Row
+            Return New Row(_owner, _owner.Cols.Count)
+        End Function
 
         ''' <summary>Height of every row in pixels.</summary>
         Public Property DefaultSize() As Integer
@@ -137,15 +177,6 @@ Namespace C1.Win.C1FlexGrid
                 _defaultSize = Math.Max(value, 1)
                 _owner.RefreshLayout()
             End Set
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Row
-            Get
-                If index < 0 OrElse index >= List.Count Then
-                    Throw New ArgumentOutOfRangeException("index", index, "Row index out of range.")
-                End If
-                Return List(index)
-            End Get
         End Property
 
         Friend Function Insert(ByVal index As Integer) As Row
@@ -163,27 +194,19 @@ Namespace C1.Win.C1FlexGrid
     End Class
 
     Public Class Column
-        Friend Owner As C1FlexGrid
-        Friend IndexValue As Integer
+        Inherits RowCol
         Private _name As String = ""
         Private _width As Integer = -1
         Private _dataType As Type
         Private _imageAlign As ImageAlignEnum = ImageAlignEnum.LeftCenter
         Private _allowEditing As Boolean = True
-        Private _allowMerging As Boolean
         Private _textAlign As TextAlignEnum = TextAlignEnum.LeftCenter
         Private _textAlignFixed As TextAlignEnum = TextAlignEnum.LeftCenter
         Private _style As CellStyle
 
         Friend Sub New(ByVal owner As C1FlexGrid)
-            Me.Owner = owner
+            MyBase.New(owner)
         End Sub
-
-        Public ReadOnly Property Index() As Integer
-            Get
-                Return IndexValue
-            End Get
-        End Property
 
         Public Property Name() As String
             Get
@@ -234,16 +257,6 @@ Namespace C1.Win.C1FlexGrid
             End Get
             Set(ByVal value As Boolean)
                 _allowEditing = value
-            End Set
-        End Property
-
-        Public Property AllowMerging() As Boolean
-            Get
-                Return _allowMerging
-            End Get
-            Set(ByVal value As Boolean)
-                _allowMerging = value
-                If Owner IsNot Nothing Then Owner.RefreshCells()
             End Set
         End Property
 
@@ -298,62 +311,25 @@ Namespace C1.Win.C1FlexGrid
     End Class
 
     Public Class ColumnCollection
-        Private ReadOnly _owner As C1FlexGrid
-        Friend ReadOnly List As New List(Of Column)
-        Private _fixed As Integer = 1
+        Inherits RowColCollection(Of Column)
 
         Friend Sub New(ByVal owner As C1FlexGrid)
-            _owner = owner
+            MyBase.New(owner, "Column")
         End Sub
 
-        ''' <summary>Number of columns, fixed ones included. Growing appends empty columns; shrinking drops the last ones and their cells.</summary>
-        Public Property Count() As Integer
-            Get
-                Return List.Count
-            End Get
-            Set(ByVal value As Integer)
-                If value < 0 Then value = 0
-                While List.Count > value
-                    Dim c As Column = List(List.Count - 1)
-                    c.Owner = Nothing
-                    c.IndexValue = -1
-                    List.RemoveAt(List.Count - 1)
-                End While
-                While List.Count < value
-                    Dim c As New Column(_owner)
-                    c.IndexValue = List.Count
-                    List.Add(c)
-                End While
-                For Each r As Row In _owner.Rows.List
-                    r.Resize(value)
-                Next
-                _owner.RefreshLayout()
-            End Set
-        End Property
+        Friend Overrides Function NewItem() As Column
+            Return New Column(_owner)
+        End Function
 
-        ''' <summary>Number of header columns at the left.</summary>
-        Public Property Fixed() As Integer
-            Get
-                Return _fixed
-            End Get
-            Set(ByVal value As Integer)
-                _fixed = Math.Max(value, 0)
-                If Count < _fixed Then Count = _fixed
-                _owner.RefreshLayout()
-            End Set
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Column
-            Get
-                If index < 0 OrElse index >= List.Count Then
-                    Throw New ArgumentOutOfRangeException("index", index, "Column index out of range.")
-                End If
-                Return List(index)
-            End Get
-        End Property
+        ''' <summary>Each row keeps a cell for each column.</summary>
+        Friend Overrides Sub Resized(ByVal count As Integer)
+            For Each r As Row In _owner.Rows.List
+                r.Resize(count)
+            Next
+        End Sub
 
         ''' <summary>The column with that Name (case-insensitive).</summary>
-        Default Public ReadOnly Property Item(ByVal name As String) As Column
+        Default Public Overloads ReadOnly Property Item(ByVal name As String) As Column
             Get
                 Dim i As Integer = IndexOf(name)
                 If i < 0 Then Throw New ArgumentException("No column named '" & name & "'.", "name")

@@ -149,17 +149,7 @@ Namespace Microsoft.Office.Interop.MSProject
         ''' Cancel. Returns whether it was deleted.</summary>
         Public Function DeleteTask(ByVal tsk As Task) As Boolean
             If tsk Is Nothing OrElse tsk.Project Is Nothing Then Throw New ArgumentException("The task is not in an open plan.")
-            Dim cancel As Boolean = False
-            If ProjectBeforeTaskDeleteEvent IsNot Nothing Then
-                For Each handler As ProjectBeforeTaskDeleteEventHandler In ProjectBeforeTaskDeleteEvent.GetInvocationList()
-                    Try
-                        handler(tsk, cancel)
-                    Catch ex As Exception
-                        ReportHandlerFailure("ProjectBeforeTaskDelete", ex)
-                    End Try
-                Next
-            End If
-            If cancel Then Return False
+            If Cancelled(ProjectBeforeTaskDeleteEvent, "ProjectBeforeTaskDelete", tsk) Then Return False
             tsk.Project.RemoveTask(tsk)
             OnPlanChanged()
             Return True
@@ -169,17 +159,7 @@ Namespace Microsoft.Office.Interop.MSProject
         ''' ProjectBeforeResourceDelete handler sets Cancel. Returns whether it was deleted.</summary>
         Public Function DeleteResource(ByVal res As Resource) As Boolean
             If res Is Nothing OrElse res.Project Is Nothing Then Throw New ArgumentException("The resource is not in an open plan.")
-            Dim cancel As Boolean = False
-            If ProjectBeforeResourceDeleteEvent IsNot Nothing Then
-                For Each handler As ProjectBeforeResourceDeleteEventHandler In ProjectBeforeResourceDeleteEvent.GetInvocationList()
-                    Try
-                        handler(res, cancel)
-                    Catch ex As Exception
-                        ReportHandlerFailure("ProjectBeforeResourceDelete", ex)
-                    End Try
-                Next
-            End If
-            If cancel Then Return False
+            If Cancelled(ProjectBeforeResourceDeleteEvent, "ProjectBeforeResourceDelete", res) Then Return False
             res.Project.RemoveResource(res)
             OnPlanChanged()
             Return True
@@ -189,26 +169,28 @@ Namespace Microsoft.Office.Interop.MSProject
         ''' ProjectBeforeAssignmentDelete handler sets Cancel. Returns whether it was deleted.</summary>
         Public Function DeleteAssignment(ByVal asg As Assignment) As Boolean
             If asg Is Nothing OrElse asg.Task Is Nothing OrElse asg.Task.Project Is Nothing Then Throw New ArgumentException("The assignment is not in an open plan.")
-            Dim cancel As Boolean = False
-            If ProjectBeforeAssignmentDeleteEvent IsNot Nothing Then
-                For Each handler As ProjectBeforeAssignmentDeleteEventHandler In ProjectBeforeAssignmentDeleteEvent.GetInvocationList()
-                    Try
-                        handler(asg, cancel)
-                    Catch ex As Exception
-                        ReportHandlerFailure("ProjectBeforeAssignmentDelete", ex)
-                    End Try
-                Next
-            End If
-            If cancel Then Return False
+            If Cancelled(ProjectBeforeAssignmentDeleteEvent, "ProjectBeforeAssignmentDelete", asg) Then Return False
             asg.Task.RemoveAssignment(asg)
             OnPlanChanged()
             Return True
         End Function
 
-        ''' <summary>Project goes on when an add-in's event handler fails; the stand-in says so on stderr.</summary>
-        Private Shared Sub ReportHandlerFailure(ByVal eventName As String, ByVal ex As Exception)
-            Console.Error.WriteLine("Project stand-in: a " & eventName & " handler failed: " & ex.ToString())
-        End Sub
+        ''' <summary>Calls each handler of a Before…Delete event with the item and a Cancel flag it may set;
+        ''' returns that flag. Project goes on when an add-in's handler fails; the stand-in says so on stderr.</summary>
+        Private Shared Function Cancelled(ByVal handlers As [Delegate], ByVal eventName As String, ByVal item As Object) As Boolean
+            If handlers Is Nothing Then Return False
+            Dim cancel As Boolean = False
+            For Each handler As [Delegate] In handlers.GetInvocationList()
+                Dim args() As Object = {item, cancel}
+                Try
+                    handler.DynamicInvoke(args)
+                Catch ex As System.Reflection.TargetInvocationException
+                    Console.Error.WriteLine("Project stand-in: a " & eventName & " handler failed: " & ex.InnerException.ToString())
+                End Try
+                cancel = CBool(args(1))
+            Next
+            Return cancel
+        End Function
 
         Friend Sub OnPlanChanged()
             RaiseEvent PlanChanged(Me, EventArgs.Empty)

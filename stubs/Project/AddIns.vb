@@ -73,37 +73,27 @@ Namespace StandIn.ProjectApp
                     Report("The COM add-in " & addIn.ProgId & " could not be loaded: " & Unwrap(ex).Message, Unwrap(ex))
                 End Try
             Next
-            For Each addIn As COMAddIn In addIns
-                If Not addIn.Connect Then Continue For
-                Try
-                    Dim custom As System.Array = New Object() {}
-                    DirectCast(addIn.Object, IDTExtensibility2).OnStartupComplete(custom)
-                Catch ex As Exception
-                    Report("OnStartupComplete of " & addIn.ProgId & " failed: " & Unwrap(ex).Message, Unwrap(ex))
-                End Try
-            Next
+            CallConnected("OnStartupComplete", Sub(extensibility, custom) extensibility.OnStartupComplete(custom))
         End Sub
 
         ''' <summary>OnBeginShutdown on each connected add-in, then OnDisconnection(ext_dm_HostShutdown) on each.</summary>
         Public Sub StopAll()
+            CallConnected("OnBeginShutdown", Sub(extensibility, custom) extensibility.OnBeginShutdown(custom))
+            CallConnected("OnDisconnection", Sub(extensibility, custom) extensibility.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom))
             For Each addIn As COMAddIn In addIns
-                If Not addIn.Connect Then Continue For
-                Try
-                    Dim custom As System.Array = New Object() {}
-                    DirectCast(addIn.Object, IDTExtensibility2).OnBeginShutdown(custom)
-                Catch ex As Exception
-                    Report("OnBeginShutdown of " & addIn.ProgId & " failed: " & Unwrap(ex).Message, Unwrap(ex))
-                End Try
-            Next
-            For Each addIn As COMAddIn In addIns
-                If Not addIn.Connect Then Continue For
-                Try
-                    Dim custom As System.Array = New Object() {}
-                    DirectCast(addIn.Object, IDTExtensibility2).OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
-                Catch ex As Exception
-                    Report("OnDisconnection of " & addIn.ProgId & " failed: " & Unwrap(ex).Message, Unwrap(ex))
-                End Try
                 addIn.Connect = False
+            Next
+        End Sub
+
+        ''' <summary>Calls one IDTExtensibility2 method on each connected add-in; a failure is reported and the others still get the call.</summary>
+        Private Sub CallConnected(ByVal method As String, ByVal callIt As Action(Of IDTExtensibility2, System.Array))
+            For Each addIn As COMAddIn In addIns
+                If Not addIn.Connect Then Continue For
+                Try
+                    callIt(DirectCast(addIn.Object, IDTExtensibility2), New Object() {})
+                Catch ex As Exception
+                    Report(method & " of " & addIn.ProgId & " failed: " & Unwrap(ex).Message, Unwrap(ex))
+                End Try
             Next
         End Sub
 
