@@ -37,6 +37,7 @@ Public Class about
             Dim license As New LicenseAgreement
             ' Modal, so this dialog waits until the licence form is closed.
             license.ShowDialog()
+            license.Dispose()
 
 
         Catch ex As Exception

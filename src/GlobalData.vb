@@ -112,7 +112,7 @@ Module GlobalData
         If My.Settings.ProjectTrusted Then
             sLogonUrl = My.Settings.ProjectURL & "/LgnIntAu.asp"
         Else
-            sLogonUrl = My.Settings.ProjectURL & "/LgnPsAu.asp" & "?un=" & My.Settings.ProjectUserName & "&pwd=" & My.Settings.ProjectPassword
+            sLogonUrl = My.Settings.ProjectURL & "/LgnPsAu.asp" & "?un=" & Uri.EscapeDataString(My.Settings.ProjectUserName) & "&pwd=" & Uri.EscapeDataString(My.Settings.ProjectPassword)
         End If
 
         Dim HttpWRequest As HttpWebRequest = _
@@ -125,8 +125,11 @@ Module GlobalData
             Dim HttpWResponse As HttpWebResponse = _
             DirectCast(HttpWRequest.GetResponse(), HttpWebResponse)
             Dim oLogonResponseDoc As New XmlDocument
-            oLogonResponseDoc.Load(HttpWResponse.GetResponseStream())
-            HttpWResponse.Close()
+            Try
+                oLogonResponseDoc.Load(HttpWResponse.GetResponseStream())
+            Finally
+                HttpWResponse.Close()
+            End Try
             sCookie = GetLogonStatus(oLogonResponseDoc)
             If sCookie.Length < 10 Then
                 System.Windows.Forms.MessageBox.Show("Microsoft Project Server logon failed. " & Chr(13) & Chr(10) & "Logon Status = " & sCookie, System.Windows.Forms.Application.ProductName)
@@ -144,6 +147,9 @@ Module GlobalData
             End If
             msg = msg & vbCrLf & " If this problem keep coming you can login by inserting the database information by clicking the Database setting..."
             System.Windows.Forms.MessageBox.Show(msg, System.Windows.Forms.Application.ProductName)
+            Return 0
+        Catch xex As XmlException
+            System.Windows.Forms.MessageBox.Show("Microsoft Project Server logon failed. " & Chr(13) & Chr(10) & "Logon Status = " & xex.Message, System.Windows.Forms.Application.ProductName)
             Return 0
 
         End Try
@@ -176,7 +182,7 @@ Module GlobalData
         Try
             Dim sqlText As String = ""
             If My.Settings.PDSSetting Then
-                sqlText = My.Settings.ProjectUserName
+                UserName = My.Settings.ProjectUserName
                 Exit Sub
             End If
 
@@ -316,7 +322,7 @@ Module GlobalData
         Catch ex As Exception
             Success = False
         Finally
-
+            CloseConnection()
 
         End Try
         Return Success
@@ -470,7 +476,7 @@ Module GlobalData
         strSel = strSel & " WWORK_VALUE / 60000 as WWORK_VALUE,   PROJ_ID,p.WPROJ_ID from "
 
         strSel = strSel & " MSP_WEB_WORK w,MSP_WEB_RESOURCES r, MSP_WEB_ASSIGNMENTS a,MSP_WEB_PROJECTS p where  a.WPROJ_ID = p.WPROJ_ID and   a.WASSN_ID = w.WASSN_ID and   r.WRES_ID = a.WRES_ID and WASSN_DELETED_IN_PROJ=0 and p.PROJ_ID= " & DBUniqeID
-        strSel = strSel & " and   w.WWORK_TYPE <>0 and   ('" & start.Year & IIf(start.Month < 10, "0" & start.Month, CStr(start.Month)) & IIf(start.Day < 10, "0" & start.Day, CStr(start.Day)) & "' <= WWORK_FINISH or '" & finish.Year & IIf(finish.Month < 10, "0" & finish.Month, CStr(finish.Month)) & IIf(finish.Day < 10, "0" & finish.Day, CStr(finish.Day)) & "'>= WWORK_START) "
+        strSel = strSel & " and   w.WWORK_TYPE <>0 and   ('" & start.Year & IIf(start.Month < 10, "0" & start.Month, CStr(start.Month)) & IIf(start.Day < 10, "0" & start.Day, CStr(start.Day)) & "' <= WWORK_FINISH and '" & finish.Year & IIf(finish.Month < 10, "0" & finish.Month, CStr(finish.Month)) & IIf(finish.Day < 10, "0" & finish.Day, CStr(finish.Day)) & "'>= WWORK_START) "
         If TaskUIID > 0 Then strSel = strSel & " and task_UID=" & TaskUIID
         If RES_UIID > 0 Then strSel = strSel & " and RES_EUID=" & RES_UIID
         strSel = strSel & " order by   WWORK_START"
@@ -484,7 +490,9 @@ Module GlobalData
         Dim strSel As String = "select  " & wField & ",AssignmentTimeStart from msp_Assignments inner join MSP_VIEW_PROJ_ASSN_TP_BY_DAY on proj_ID=ProjectUniqueID and AssignmentUniqueID=ASSN_UID "
         strSel = strSel & " where task_UID=" & Task_UID & " and msp_Assignments.RES_UID=(select RES_UID from MSP_resources where res_ID =" & RES_UID & " and proj_ID=" & Proj_ID & ")  "
         strSel = strSel & " and proj_ID= " & Proj_ID
-        strSel = strSel & " and (AssignmentTimeStart>='" & sDate.Year & IIf(sDate.Month < 10, "0" & sDate.Month, sDate.Month) & IIf(sDate.Day < 10, "0" & sDate.Day, sDate.Day) & "' or AssignmentTimeFinish <='" & fDate.Year & IIf(fDate.Month < 10, "0" & fDate.Month, fDate.Month) & IIf(fDate.Day < 10, "0" & fDate.Day, fDate.Day) & "')"
+        ' A day's row finishes during that day, so the range runs to the start of the next day.
+        fDate = DateAdd(DateInterval.Day, 1, fDate)
+        strSel = strSel & " and (AssignmentTimeStart>='" & sDate.Year & IIf(sDate.Month < 10, "0" & sDate.Month, sDate.Month) & IIf(sDate.Day < 10, "0" & sDate.Day, sDate.Day) & "' and AssignmentTimeFinish <='" & fDate.Year & IIf(fDate.Month < 10, "0" & fDate.Month, fDate.Month) & IIf(fDate.Day < 10, "0" & fDate.Day, fDate.Day) & "')"
 
 
         If Not EventLog.Exists(strProgram) Then

@@ -332,7 +332,7 @@ Public Class Msp
             GlobalData.OpenSm.WindowState = FormWindowState.Normal
             GlobalData.OpenSm.Show()
         Catch ex As Exception
-
+            GlobalData.Error_Handler(ex, "msp:btnOpenSmart_Click", True)
         End Try
 
     End Sub

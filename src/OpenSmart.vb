@@ -207,7 +207,7 @@ Public Class OpenSmart
                     ' Filters read grid columns by position: 2 name, 3 manager, 4 checked out, 5
                     ' checked out by. The query's column order must keep these positions.
                     Dim column As Integer = CInt(IIf(RadioButton2.Checked, 3, 5))
-                    Dim value As String = CStr(C1FlexGridOpen.Rows(i).Item(column))
+                    Dim value As String = Convert.ToString(C1FlexGridOpen.Rows(i).Item(column))
 
                     ' Index 0 is the "By Project Manager" heading, which hides nothing.
                     If Not value.Equals(pmList.SelectedItem.ToString) And pmList.SelectedIndex > 0 Then
@@ -229,7 +229,7 @@ Public Class OpenSmart
                 End If
 
                 If Not searchbox.Text.Equals("Search Text") And C1FlexGridOpen.Rows(i).Visible Then
-                    Dim value As String = CStr(C1FlexGridOpen.Rows(i).Item(2))
+                    Dim value As String = Convert.ToString(C1FlexGridOpen.Rows(i).Item(2))
 
 
                     If value.ToLower.IndexOf(searchbox.Text.ToLower) < 0 Then
@@ -361,7 +361,7 @@ Public Class OpenSmart
             ' dialog up.
             Close()
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
     End Sub

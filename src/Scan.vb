@@ -208,8 +208,8 @@ Public Class Scan
             ' projectManagerID stays 0 and the per-task manager check is skipped.
             If Not IsNothing(PM) Then
                 ttrows = PM.Select()
-                ProjMan = IIf(ttrows.Length > 0, ttrows(0)(1), "TBD")
-                projectManagerID = IIf(ttrows.Length > 0, ttrows(0)(0), 0)
+                ProjMan = If(ttrows.Length > 0, ttrows(0)(1), "TBD")
+                projectManagerID = If(ttrows.Length > 0, ttrows(0)(0), 0)
                 PropValText = PropValText & "Project Manager:" & ProjMan & vbCrLf & vbCrLf
                 taskArryPropArea(3) = ImageList1.Images(3)
                 projectrow = True
@@ -368,7 +368,7 @@ Public Class Scan
                     taskArr(iRow) = Math.Round(taskwork_ra, 2)
                     iRow = iRow + 1
 
-                    Dim ErrorsText As String = ErrorCheck(propAreaInt, resourcework_ra, taskwork_ra, restimescaledata_ra, ts, "Act. Work Prot", resourcework_pwa)
+                    Dim ErrorsText As String = ErrorCheck(propAreaInt, taskwork_ra, resourcework_ra, restimescaledata_ra, ts, "Act. Work Prot", resourcework_pwa)
                     If ErrorsText.Length > 0 Then
                         bhaveproblem = True
                         failedDimensions = failedDimensions & ErrorsText & vbCrLf
@@ -598,8 +598,8 @@ Public Class Scan
                 ' form loads are not seen until it is reopened.
                 ApprovedPWAData = GlobalData.GetDataTable(GlobalData.getTimepahedataApproved(CType(GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID, Integer), CDate(GlobalData.objmsp.CurrProject.ActiveProject.Start), CDate(GlobalData.objmsp.CurrProject.ActiveProject.Finish), 0, 0), "", "Scan_Load")
 
-                ' Set only after the fetch returned. If the fetch raises, the empty catch leaves
-                ' BConnected as it was.
+                ' Set only after the fetch returned. If the fetch raises, the catch shows the error
+                ' and leaves BConnected as it was.
                 GlobalData.BConnected = True
                 GlobalData.cleanUpDataTable(ApprovedPWAData)
                 DatabaseProjectUniqueID = CType(GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID, Integer)
@@ -621,7 +621,7 @@ Public Class Scan
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -978,7 +978,7 @@ Public Class Scan
                         ' All seven columns of a week get the same "first - last" text in row 0 so
                         ' fixed merging joins them. addHourstoArray and FixCopyFromPwatoTimeScale
                         ' read the first ten characters back as the week's first day.
-                        C1FlexGridDetail(0, (pos + (step1) + step2)) = WeekStart.ToString.Substring(0, 10) & "    -    " & DateAdd(DateInterval.Day, step1 + 6, tempstartsdate).ToString.Substring(0, 10)
+                        C1FlexGridDetail(0, (pos + (step1) + step2)) = WeekStart.ToShortDateString & "    -    " & DateAdd(DateInterval.Day, step1 + 6, tempstartsdate).ToShortDateString
                         correctDate = DateAdd(DateInterval.Day, step1 + step2, tempstartsdate)
                         weekdaynumber = DatePart(DateInterval.Weekday, correctDate)
                         C1FlexGridDetail(2, (pos + (step1) + step2)) = GlobalData.getDaybynumber(weekdaynumber)
@@ -1317,8 +1317,8 @@ Public Class Scan
 
             aryRow(0) = curAssignment.ResourceUniqueID
             aryRow(1) = curAssignment.ResourceName
-            aryRow(2) = curAssignment.Start.ToString.Substring(0, 10)
-            aryRow(3) = curAssignment.Finish.ToString.Substring(0, 10)
+            aryRow(2) = CDate(curAssignment.Start).ToShortDateString
+            aryRow(3) = CDate(curAssignment.Finish).ToShortDateString
 
             aryRow(4) = IIf(ovt, "PWA ovt.", "PWA")
 
@@ -1395,8 +1395,8 @@ Public Class Scan
 
             aryRow(1) = task.Name
 
-            aryRow(2) = task.Start.ToString.Substring(0, 10)
-            aryRow(3) = task.Finish.ToString.Substring(0, 10)
+            aryRow(2) = CDate(task.Start).ToShortDateString
+            aryRow(3) = CDate(task.Finish).ToShortDateString
 
             aryRow(5) = CDbl(task.ActualWork) / 60
             If chbaw.Checked Then
@@ -1407,8 +1407,8 @@ Public Class Scan
             End If
 
             aryRow(1) = task.Name
-            aryRow(2) = task.Start.ToString.Substring(0, 10)
-            aryRow(3) = task.Finish.ToString.Substring(0, 10)
+            aryRow(2) = CDate(task.Start).ToShortDateString
+            aryRow(3) = CDate(task.Finish).ToShortDateString
 
             aryRow(5) = CDbl(task.ActualWorkProtected) / 60
             If chbawp.Checked Then
@@ -1419,8 +1419,8 @@ Public Class Scan
             End If
 
             aryRow(1) = task.Name
-            aryRow(2) = task.Start.ToString.Substring(0, 10)
-            aryRow(3) = task.Finish.ToString.Substring(0, 10)
+            aryRow(2) = CDate(task.Start).ToShortDateString
+            aryRow(3) = CDate(task.Finish).ToShortDateString
 
             aryRow(5) = CDbl(task.ActualOvertimeWork) / 60
 
@@ -1431,8 +1431,8 @@ Public Class Scan
 
             End If
             aryRow(1) = task.Name
-            aryRow(2) = task.Start.ToString.Substring(0, 10)
-            aryRow(3) = task.Finish.ToString.Substring(0, 10)
+            aryRow(2) = CDate(task.Start).ToShortDateString
+            aryRow(3) = CDate(task.Finish).ToShortDateString
             aryRow(5) = CDbl(task.ActualOvertimeWorkProtected) / 60
 
             If chbaowp.Checked Then
@@ -1445,7 +1445,7 @@ Public Class Scan
             For Each curAssignment In task.Assignments
 
                 i = i + 1
-                ProgressBar1.Increment(i)
+                ProgressBar1.Increment(1)
                 Application.DoEvents()
                 If chbaw.Checked Then
                     getTotalResourceWorkDetail(i, curAssignment, Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWork, Microsoft.Office.Interop.MSProject.PjTimescaleUnit.pjTimescaleDays, task)
@@ -1545,8 +1545,8 @@ Public Class Scan
 
             For i = 8 To C1FlexGridDetail.Cols.Count - 1
                 tickerstr = C1FlexGridDetail(0, i)
-                ' Headers hold the first ten characters of Date.ToString, so this parse depends on
-                ' the same culture format that wrote them.
+                ' Headers start with the short date, so this parse depends on the same culture
+                ' format that wrote them.
                 tickerstr = tickerstr.Substring(0, 10)
                 holdeDate = CType(tickerstr, Date)
 
@@ -1588,8 +1588,8 @@ Public Class Scan
 
             aryRow(0) = curAssignment.ResourceUniqueID
             aryRow(1) = curAssignment.ResourceName
-            aryRow(2) = curAssignment.Start.ToString.Substring(0, 10)
-            aryRow(3) = curAssignment.Finish.ToString.Substring(0, 10)
+            aryRow(2) = CDate(curAssignment.Start).ToShortDateString
+            aryRow(3) = CDate(curAssignment.Finish).ToShortDateString
             Dim strin As String
             strin = ""
             Select Case type
@@ -1630,11 +1630,11 @@ Public Class Scan
             Aworktaskprogress.Minimum = 0
             For Each row In rows
                 rowINPH = rowINPH + 1
-                Aworktaskprogress.Increment(rowINPH)
+                Aworktaskprogress.Increment(1)
 
                 System.Windows.Forms.Application.DoEvents()
 
-                Datestr = CStr(row("AssignmentTimeStart")).Substring(0, 10)
+                Datestr = CDate(row("AssignmentTimeStart")).ToShortDateString
                 Dim holdeDate As Date
 
                 holdeDate = CType(Datestr, Date)
@@ -1799,7 +1799,9 @@ Public Class Scan
                     Next
                 End If
             Next
+            Return True
         Catch ex As Exception
+            MsgBox("Cant  copy to Actual:" & ex.Message)
         End Try
 
 end1:
@@ -1848,10 +1850,11 @@ end1:
 
 
             ' Only the unprotected fields are written here; prot stays False.
-            If chbaw.Checked Then FixCopyFromPwatoTimeScale("PWA")
-            If chbaow.Checked Then FixCopyFromPwatoTimeScale("PWA ovt.")
+            Dim copied As Boolean = True
+            If chbaw.Checked Then copied = FixCopyFromPwatoTimeScale("PWA")
+            If chbaow.Checked Then copied = FixCopyFromPwatoTimeScale("PWA ovt.") And copied
             Me.Cursor = Cursors.Default
-            MsgBox("All hours have been copied from PWA to ACT./ACT. OVT Work. In order the changes take affect you must save the poject. (ATT:PWA could have been changed by the resources in the mean time)")
+            If copied Then MsgBox("All hours have been copied from PWA to ACT./ACT. OVT Work. In order the changes take affect you must save the poject. (ATT:PWA could have been changed by the resources in the mean time)")
             btnScanDetai.Enabled = True
             btnCopyToact.Enabled = True
             btnScan.Enabled = True

@@ -1,8 +1,8 @@
 Option Strict On
 ''' <summary>
 ''' Tools window: change a plan's manager, republish assignments, check in projects, switch the
-''' deletion alerts and rename published projects. Most handlers swallow exceptions, so a failure
-''' usually just leaves the form unchanged.
+''' deletion alerts and rename published projects. Load and the list fillers swallow exceptions, so
+''' a failure there just leaves the form unchanged; the buttons show theirs in a message.
 ''' </summary>
 Public Class Tools
     Inherits System.Windows.Forms.Form
@@ -52,7 +52,7 @@ Public Class Tools
                 BConnected = False
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message())
         End Try
 
     End Sub
@@ -155,6 +155,7 @@ Public Class Tools
                 MsgBox("You have changed the project manager of this project.")
             End If
         Catch ex As Exception
+            MsgBox(ex.Message())
         End Try
     End Sub
 
@@ -208,6 +209,7 @@ Public Class Tools
                 MsgBox("All " & UserName & "'s  projects are checked if", MsgBoxStyle.Information)
             End If
         Catch ex As Exception
+            MsgBox(ex.Message())
         End Try
     End Sub
 

@@ -24,8 +24,9 @@ Module general
                 End If
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
-        Return xmldata.Tables(2)
+        Return If(xmldata.Tables.Count > 2, xmldata.Tables(2), New DataTable)
 
     End Function
 #End Region

@@ -91,6 +91,8 @@ Public Class OpenSmartTests
 
     <Fact>
     Public Sub TheFiltersHideTheRowsThatDoNotMatch()
+        ' Gamma checked out by no one known: an empty cell in the checked-out-by column.
+        StandIn.Store.Execute("UPDATE MSP_PROJECTS SET PROJ_CHECKOUTBY = NULL WHERE PROJ_ID = 13")
         Dim app As Microsoft.Office.Interop.MSProject.Application = Nothing
         Dim f = StartSmartOpen(app)
         Dim search = Sub(manager As String, byManager As Boolean, checkedOut As Integer, text As String)
@@ -129,7 +131,9 @@ Public Class OpenSmartTests
     Public Sub ProjectServerModeListsTheProjectsFromPds()
         Harness.Settings.PDSSetting = True
         Harness.Settings.ProjectUserName = "Maria Jensen"
-        Harness.Settings.ProjectPassword = "maria"
+        ' A password with characters that have a meaning in an address.
+        StandIn.Store.Execute("UPDATE MSP_WEB_RESOURCES SET WRES_PASSWORD = 'm&ria+1' WHERE RES_NAME = 'Maria Jensen'")
+        Harness.Settings.ProjectPassword = "m&ria+1"
         Dim app As Microsoft.Office.Interop.MSProject.Application = Nothing
         Dim f = StartSmartOpen(app)
         ' Name, read only (Maria may write only her own plans), checked out, checked out by (not available).
@@ -148,5 +152,35 @@ Public Class OpenSmartTests
                 End Sub)
         Assert.Equal({"Gamma.Published"}, VisibleNames(f))
         Assert.Equal({"In order to use this function you need to have full access to MS Project Database..."}, Gui.Messages.Distinct())
+    End Sub
+
+    <Fact>
+    Public Sub AFailedProjectServerLogonShowsWhyAndAnEmptyList()
+        Harness.Settings.PDSSetting = True
+        Harness.Settings.ProjectUserName = "Maria Jensen"
+        Harness.Settings.ProjectPassword = "wrong"
+        Dim app As Microsoft.Office.Interop.MSProject.Application = Nothing
+        Dim f = StartSmartOpen(app)
+        Assert.Equal(1, f.C1FlexGridOpen.Rows.Count)
+        Assert.StartsWith("Microsoft Project Server logon failed.", Gui.Messages.Single())
+        ' An address whose page is no logon reply fails the same way.
+        Dim page As New System.Net.HttpListener
+        page.Prefixes.Add("http://127.0.0.1:" & (Harness.HttpPort + 1) & "/")
+        page.Start()
+        page.BeginGetContext(Sub(r)
+                                 Dim answer = page.EndGetContext(r).Response
+                                 Dim text = System.Text.Encoding.UTF8.GetBytes("Service unavailable")
+                                 answer.OutputStream.Write(text, 0, text.Length)
+                                 answer.Close()
+                             End Sub, Nothing)
+        Harness.Settings.ProjectURL = "http://127.0.0.1:" & (Harness.HttpPort + 1) & "/ProjectServer"
+        Try
+            Harness.Click(app, "&Smart Open")
+        Finally
+            page.Close()
+        End Try
+        Assert.Equal(1, GlobalData.OpenSm.C1FlexGridOpen.Rows.Count)
+        Assert.Equal(2, Gui.Messages.Count)
+        Assert.StartsWith("Microsoft Project Server logon failed.", Gui.Messages(1))
     End Sub
 End Class

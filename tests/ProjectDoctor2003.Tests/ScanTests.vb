@@ -64,18 +64,39 @@ Public Class ScanTests
     End Sub
 
     <Fact>
+    Public Sub APlanWithNoManagerOnTheServerIsScannedAsTbd()
+        StandIn.Store.Execute("UPDATE MSP_WEB_PROJECTS SET WRES_ID = 0 WHERE PROJ_ID = 11")
+        Dim grid = OpenScan()
+        Assert.Equal(11, grid.Rows.Count)
+        Assert.StartsWith("Project Manager:TBD", Note(grid, ProjectRow))
+    End Sub
+
+    <Fact>
     Public Sub ScanDetailShowsTheSelectedTaskDayByDay()
         OpenScan()
+        ' Actuals on Thursday, after Review's finish, stay out of its detail.
+        StandIn.Store.Execute("INSERT INTO MSP_VIEW_PROJ_ASSN_TP_BY_DAY VALUES (11, 2, '2026-03-12 08:00:00', '2026-03-12 17:00:00', 480000, 480000, 0, 0)")
         Harness.ClickCell(CType(Harness.Field(scan, "_C1FlexGridScan"), Grid), ReviewRow, 4)
-        Gui.Run(Sub() scan.btnScanDetai.PerformClick())
+        ' In a culture whose dates have no leading zeros.
+        Gui.Run(Sub()
+                    Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+                    Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+                    Try
+                        scan.btnScanDetai.PerformClick()
+                    Finally
+                        Threading.Thread.CurrentThread.CurrentCulture = culture
+                    End Try
+                End Sub)
         Dim grid = Detail()
         ' One week from the task's Monday, 9 March; then the task rows and Sofie Berg's rows.
         Assert.Equal(15, grid.Cols.Count)
-        Assert.Equal("03/09/2026    -    03/15/2026", grid(0, 8))
+        Assert.Equal("3/9/2026    -    3/15/2026", grid(0, 8))
+        Assert.Equal("3/9/2026", grid(7, 2))
         Assert.Equal({"Act. Work", "Act. Work prot", "Act. Ovt. Work", "Act. Ovt. Work prot", "Act. Work", "Act. Work prot", "PWA", "Act. Ovt. Work", "Act. Ovt. Work prot", "PWA ovt."},
                      Enumerable.Range(3, 10).Select(Function(r) CStr(grid(r, 4))).ToArray())
         ' The plan's timephased actual work from the database against the PWA hours.
         Assert.Equal(New Object() {"Sofie Berg", 16.0, Nothing, 16.0, 8.0, 8.0, Nothing}, New Object() {grid(7, 1), grid(7, 5), grid(7, 6), grid(7, 7), grid(7, 8), grid(7, 9), grid(7, 10)})
+        Assert.Equal(New Object() {24.0, 8.0, 8.0, 8.0}, Cells(grid, 8, 7, 10))
         Assert.Equal(New Object() {24.0, 8.0, 8.0, 8.0}, Cells(grid, 9, 7, 10))
         Assert.True(scan.btnCopyToact.Visible)
         Assert.Empty(Gui.Unexpected)
@@ -96,6 +117,20 @@ Public Class ScanTests
         Gui.Run(Sub() scan.btnScan.PerformClick())
         Assert.Equal("", Note(CType(Harness.Field(scan, "_C1FlexGridScan"), Grid), ReviewRow))
         Assert.Empty(Gui.Unexpected)
+    End Sub
+
+    <Fact>
+    Public Sub ACopyThatFailsDoesNotSayAllWasCopied()
+        OpenScan()
+        Harness.ClickCell(CType(Harness.Field(scan, "_C1FlexGridScan"), Grid), ReviewRow, 4)
+        Gui.Run(Sub() scan.btnScanDetai.PerformClick())
+        ' The plan is closed in Project before the copy.
+        Gui.Run(Sub() app.FileClose())
+        Gui.Answer(Gui.Reply(DialogResult.Yes), Gui.Reply(DialogResult.OK), Gui.Reply(DialogResult.OK))
+        Gui.Run(Sub() scan.btnCopyToact.PerformClick())
+        Assert.Equal(3, Gui.Messages.Count)
+        Assert.StartsWith("Cant  copy to Actual:", Gui.Messages(1))
+        Assert.StartsWith("Cant  copy to Actual:", Gui.Messages(2))
     End Sub
 
     <Fact>
@@ -177,6 +212,7 @@ Public Class ScanTests
     Public Sub PwaRowsOverSeveralDaysAreSplitIntoDays()
         Dim pwa = GlobalData.GetDataTable(GlobalData.getTimepahedataApproved(11, #3/2/2026#, #3/20/2026#, 2, 0))
         Assert.Equal(1, pwa.Rows.Count)
+        Assert.Equal(0, GlobalData.GetDataTable(GlobalData.getTimepahedataApproved(11, #4/1/2026#, #4/30/2026#, 2, 0)).Rows.Count)
         Assert.Equal(5, pwa.Rows(0)("wd"))
         GlobalData.cleanUpDataTable(pwa)
         Assert.Equal({#3/2/2026#, #3/3/2026#, #3/4/2026#, #3/5/2026#, #3/6/2026#}, pwa.Select("", "WWORK_START").Select(Function(r) CDate(r("WWORK_START"))).ToArray())

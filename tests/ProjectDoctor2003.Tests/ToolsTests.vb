@@ -121,6 +121,7 @@ Public Class ToolsTests
         Gui.Answer(Gui.Reply(DialogResult.Yes), Gui.Reply(DialogResult.OK))
         Gui.Run(Sub() f.checkallprojets.PerformClick())
         Assert.Equal(2, Gui.Messages.Count)
+        Assert.Equal("Are you sure that you want to check in all Maria Jensen's in PWA ?", Gui.Messages(0))
         Assert.Equal("Gamma.Published", CheckedOut())
     End Sub
 
