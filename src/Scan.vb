@@ -638,16 +638,16 @@ Public Class Scan
             w1 = getTotalResourceWork(ts, type, Microsoft.Office.Interop.MSProject.PjTimescaleUnit.pjTimescaleYears, w3)
 
             Select Case type
-                Case 10 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWork
+                Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWork
                     w2 = w2 + CDbl(IIf(IsNumeric(ts.ActualWork), ts.ActualWork, 0)) / 60
 
-                Case 630 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWorkProtected
+                Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWorkProtected
                     w2 = w2 + CDbl(IIf(IsNumeric(ts.ActualWorkProtected), ts.ActualWorkProtected, 0)) / 60
 
-                Case 13 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWork
+                Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWork
                     w2 = w2 + CDbl(IIf(IsNumeric(ts.ActualOvertimeWork), ts.ActualOvertimeWork, 0)) / 60
 
-                Case 631 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWorkProtected
+                Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWorkProtected
                     w2 = w2 + CDbl(IIf(IsNumeric(ts.ActualOvertimeWorkProtected), ts.ActualOvertimeWorkProtected, 0)) / 60
 
             End Select
@@ -678,13 +678,13 @@ Public Class Scan
             For Each curAssignment In task.Assignments
 
                 Select Case type
-                    Case 10 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWork
+                    Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWork
                         resHours = resHours + (CDbl(IIf(IsNumeric(curAssignment.ActualWork), curAssignment.ActualWork, 0)) / 60)
-                    Case 630 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWorkProtected
+                    Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWorkProtected
                         resHours = resHours + (CDbl(IIf(IsNumeric(curAssignment.ActualWorkProtected), curAssignment.ActualWorkProtected, 0)) / 60)
-                    Case 13 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWork
+                    Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWork
                         resHours = resHours + (CDbl(IIf(IsNumeric(curAssignment.ActualOvertimeWork), curAssignment.ActualOvertimeWork, 0)) / 60)
-                    Case 631 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWorkProtected
+                    Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWorkProtected
                         resHours = resHours + (CDbl(IIf(IsNumeric(curAssignment.ActualOvtWorkProtected), curAssignment.ActualOvtWorkProtected, 0)) / 60)
                 End Select
 
@@ -1593,20 +1593,20 @@ Public Class Scan
             Dim strin As String
             strin = ""
             Select Case type
-                Case 10 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWork
+                Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWork
                     aryRow(5) = Math.Round(CDbl(IIf(IsNumeric(curAssignment.ActualWork), curAssignment.ActualWork, 0)) / 60, 2)
                     aryRow(4) = "Act. Work"
                     strin = " isnull(AssignmentTimeActualWork,0) as AssignmentTimeActualWork "
-                Case 630 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWorkProtected
+                Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWorkProtected
                     aryRow(5) = Math.Round(CDbl(IIf(IsNumeric(curAssignment.ActualWorkProtected), curAssignment.ActualWorkProtected, 0)) / 60, 2)
                     aryRow(4) = "Act. Work prot"
 
                     strin = " isnull(AssignmentTimeActualWorkProtected,0) as AssignmentTimeActualWorkProtected "
-                Case 13 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWork
+                Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWork
                     aryRow(5) = Math.Round(CDbl(IIf(IsNumeric(curAssignment.ActualOvertimeWork), curAssignment.ActualOvertimeWork, 0)) / 60, 2)
                     aryRow(4) = "Act. Ovt. Work"
                     strin = "isnull(AssignmentTimeActualovertimeWork,0) as AssignmentTimeActualovertimeWork "
-                Case 631 'Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWorkProtected
+                Case Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualOvertimeWorkProtected
                     aryRow(4) = "Act. Ovt. Work prot"
                     aryRow(5) = Math.Round(CDbl(IIf(IsNumeric(curAssignment.ActualOvtWorkProtected), curAssignment.ActualOvtWorkProtected, 0)) / 60, 2)
                     strin = "isnull(AssignmentTimeActualovertimeWorkProtected , 0) as AssignmentTimeActualovertimeWorkProtected "
