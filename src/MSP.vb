@@ -66,7 +66,7 @@ Public Class Msp
 
             ' The last argument True adds the popup as temporary, so it is not kept in the host's
             ' saved menu layout and is rebuilt each load.
-            MspMenuBar = CType((CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).CommandBars.Item("Menu Bar").Controls.Add(MsoControlType.msoControlPopup, Missing.Value, Missing.Value, Missing.Value, True)), CommandBarPopup)      '---------> Main menu  
+            MspMenuBar = CType(CurrProject.CommandBars.Item("Menu Bar").Controls.Add(MsoControlType.msoControlPopup, Missing.Value, Missing.Value, Missing.Value, True), CommandBarPopup)      '---------> Main menu  
             intStep = 1
             ' ResetCommandBar finds the menu by this exact caption, so both must stay in step.
             MspMenuBar.Caption = "MSP Doctor"
@@ -215,8 +215,8 @@ Public Class Msp
             ' The loop walks backwards because Delete shifts the indexes of later controls. Every
             ' control captioned "MSP Doctor" is removed, including duplicates left by repeated
             ' SetCommandBar calls.
-            For i = CType(CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).CommandBars.Item("Menu Bar"), Microsoft.Office.Core.CommandBar).Controls.Count To 1 Step -1
-                tCmBarControl = CType(CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).CommandBars.Item("Menu Bar"), Microsoft.Office.Core.CommandBar).Controls(i)
+            For i = CurrProject.CommandBars.Item("Menu Bar").Controls.Count To 1 Step -1
+                tCmBarControl = CurrProject.CommandBars.Item("Menu Bar").Controls(i)
                 If tCmBarControl.Caption = "MSP Doctor" Then
                     tCmBarControl.Delete()
                 End If
@@ -350,12 +350,12 @@ Public Class Msp
         End If
         ' The assignment carries the plan-local resource ID, so a scalar query turns it into the
         ' ID the approved-hours query expects before that query is built.
-        sqlstring = GlobalData.getResEUIDByResID(CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.DatabaseProjectUniqueID, asg.ResourceID)
+        sqlstring = GlobalData.getResEUIDByResID(CurrProject.ActiveProject.DatabaseProjectUniqueID, asg.ResourceID)
 
         resid = GlobalData.RunScalar(sqlstring, "", "")
         ' Approved hours are searched only between the active project's Start and Finish. The task
         ' slot gets 0 here, and the resource ID goes last.
-        sqlcalldebt = GlobalData.getTimepahedataApproved(CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.DatabaseProjectUniqueID, CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.Start, CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.Finish, 0, resid)
+        sqlcalldebt = GlobalData.getTimepahedataApproved(CurrProject.ActiveProject.DatabaseProjectUniqueID, CurrProject.ActiveProject.Start, CurrProject.ActiveProject.Finish, 0, resid)
         debtdt = GlobalData.GetDataTable(sqlcalldebt, "", "")
         ' The prompt appears only when approved rows exist and the plan shows no actual work (CInt
         ' of ActualWork is 0). VB "And" does not short-circuit, so ActualWork is read even when no
@@ -378,7 +378,7 @@ Public Class Msp
 
         ' The resource's EnterpriseUniqueID goes in the resource slot directly, with 0 for the
         ' task, so no ID lookup is needed here.
-        Dim sqlcalldebt As String = GlobalData.getTimepahedataApproved(CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.DatabaseProjectUniqueID, CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.Start, CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.Finish, 0, res.EnterpriseUniqueID)
+        Dim sqlcalldebt As String = GlobalData.getTimepahedataApproved(CurrProject.ActiveProject.DatabaseProjectUniqueID, CurrProject.ActiveProject.Start, CurrProject.ActiveProject.Finish, 0, res.EnterpriseUniqueID)
         debtdt = GlobalData.GetDataTable(sqlcalldebt, "", "")
         ' Unlike task and assignment deletes, there is no ActualWork condition, so any approved
         ' row triggers the prompt.
@@ -397,7 +397,7 @@ Public Class Msp
             Exit Sub
         End If
         ' The task's UniqueID goes in the task slot and 0 in the resource slot.
-        daystring = GlobalData.getTimepahedataApproved(CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.DatabaseProjectUniqueID, CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.Start, CType(CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject.Finish, tsk.UniqueID, 0)
+        daystring = GlobalData.getTimepahedataApproved(CurrProject.ActiveProject.DatabaseProjectUniqueID, CurrProject.ActiveProject.Start, CurrProject.ActiveProject.Finish, tsk.UniqueID, 0)
         debtdt = GlobalData.GetDataTable(daystring, "", "")
         If debtdt.Select().Length > 0 And CInt(tsk.ActualWork) = 0 Then
             If MsgBox("The task " & tsk.Name & " has hours in PWA, are you sure you want to delete ? ", MsgBoxStyle.YesNo) = MsgBoxResult.No Then

@@ -82,7 +82,7 @@ Public Class PDSSetting
             dbPassword.Text = My.Settings.ProjectPassword
             useTrusted.Checked = My.Settings.ProjectTrusted
             If URLName.Text.Equals("") Then
-                URLName.Text = (CType(CType(GlobalData.objmsp.CurrProject, Microsoft.Office.Interop.MSProject._MSProject).ActiveProject, Microsoft.Office.Interop.MSProject._IProjectDoc).ServerURL)
+                URLName.Text = GlobalData.objmsp.CurrProject.ActiveProject.ServerURL
             End If
         Catch ex As Exception
         End Try

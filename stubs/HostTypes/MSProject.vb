@@ -29,20 +29,8 @@ Namespace Microsoft.Office.Interop.MSProject
         pjCurrentProject = 1
     End Enum
 
-    ''' <summary>The application's own interface, as the add-in casts to it.</summary>
-    Public Interface _MSProject
-        ReadOnly Property CommandBars As CommandBars
-        ReadOnly Property ActiveProject As Project
-    End Interface
-
-    ''' <summary>A project document's interface, as the add-in casts to it.</summary>
-    Public Interface _IProjectDoc
-        ReadOnly Property ServerURL As String
-    End Interface
-
     ''' <summary>Project itself: command bars, the open plans, the File commands and the delete events.</summary>
     Public Class Application
-        Implements _MSProject
 
         Private ReadOnly commandBarsValue As New CommandBars
         Private ReadOnly openProjects As New List(Of Project)
@@ -65,14 +53,14 @@ Namespace Microsoft.Office.Interop.MSProject
             openProjects.Add(Project.Blank(Me, "Project1"))
         End Sub
 
-        Public ReadOnly Property CommandBars As CommandBars Implements _MSProject.CommandBars
+        Public ReadOnly Property CommandBars As CommandBars
             Get
                 Return commandBarsValue
             End Get
         End Property
 
         ''' <summary>The plan in front, or Nothing when none is open.</summary>
-        Public ReadOnly Property ActiveProject As Project Implements _MSProject.ActiveProject
+        Public ReadOnly Property ActiveProject As Project
             Get
                 If openProjects.Count = 0 Then Return Nothing
                 Return openProjects(openProjects.Count - 1)
@@ -199,7 +187,6 @@ Namespace Microsoft.Office.Interop.MSProject
 
     ''' <summary>One open plan.</summary>
     Public Class Project
-        Implements _IProjectDoc
 
         Private ReadOnly app As Application
         Private ReadOnly tasksValue As Tasks
@@ -283,7 +270,7 @@ Namespace Microsoft.Office.Interop.MSProject
         End Property
 
         ''' <summary>The Project Server address, from appSettings "ServerURL" (empty when not set).</summary>
-        Public ReadOnly Property ServerURL As String Implements _IProjectDoc.ServerURL
+        Public ReadOnly Property ServerURL As String
             Get
                 Return If(ServerDatabase.Setting("ServerURL"), "")
             End Get
