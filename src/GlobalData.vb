@@ -208,7 +208,6 @@ Module GlobalData
     End Sub
 
     Friend Function RunCommand(ByRef QueryString As String, Optional ByVal className As String = "", Optional ByVal methodName As String = "") As Boolean
-        Dim RetVal As Boolean
 
         Try
             Dim cmdDB As New SqlCommand

@@ -103,13 +103,12 @@ Public Class OpenSmart
             Dim allpm() As DataRow
             pmList.Items.Clear()
             pmList.Items.Add("By Project Manager")
-            Dim idx As Integer = 0
             allpm = PMDATA.Select()
             For i As Integer = 0 To allpm.Length - 1
                 pmList.Items.Add(allpm(i)(1))
 
             Next
-            pmList.SelectedIndex = idx
+            pmList.SelectedIndex = 0
 
         Catch ex As Exception
 
@@ -250,7 +249,6 @@ Public Class OpenSmart
     Private Sub SetupGridPDS()
         Try
             Dim editStyle As C1.Win.C1FlexGrid.CellStyle
-            Dim i As Integer = 0
             With C1FlexGridOpen
                 .Clear()
                 ' Column 0 is the row header, plus columns 1 to 6 for data.
@@ -343,10 +341,10 @@ Public Class OpenSmart
             ' the dialog open.
             Dim value As String = CStr(C1FlexGridOpen.Rows(C1FlexGridOpen.RowSel).Item(4))
             If value.Equals("Yes") Then
-                Dim yes As MsgBoxResult = MsgBox("The project " + _
+                Dim answer As MsgBoxResult = MsgBox("The project " + _
                     CStr(C1FlexGridOpen.Rows(C1FlexGridOpen.RowSel).Item(2)) + _
                     " is checked out. Do you want to open it as read only.", MsgBoxStyle.OkCancel, "Project Checked out")
-                If yes = MsgBoxResult.Cancel Then
+                If answer = MsgBoxResult.Cancel Then
                     Exit Sub
                 End If
                 openmode = True

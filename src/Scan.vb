@@ -84,7 +84,6 @@ Public Class Scan
 
         Dim rows As DataRow()
         Dim row As DataRow
-        Dim strSelect As String
         Try
             rows = ApprovedPWAData.Select("task_UID=" & TaskUID & " and WWORK_TYPE=" & CInt(IIf(overwork, 2, 1)))
             x = 1
@@ -596,15 +595,15 @@ Public Class Scan
 
                 ' All later lookups filter this in-memory table, so server changes made after the
                 ' form loads are not seen until it is reopened.
-                ApprovedPWAData = GlobalData.GetDataTable(GlobalData.getTimepahedataApproved(CType(GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID, Integer), CDate(GlobalData.objmsp.CurrProject.ActiveProject.Start), CDate(GlobalData.objmsp.CurrProject.ActiveProject.Finish), 0, 0), "", "Scan_Load")
+                ApprovedPWAData = GlobalData.GetDataTable(GlobalData.getTimepahedataApproved(GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID, CDate(GlobalData.objmsp.CurrProject.ActiveProject.Start), CDate(GlobalData.objmsp.CurrProject.ActiveProject.Finish), 0, 0), "", "Scan_Load")
 
                 ' Set only after the fetch returned. If the fetch raises, the catch shows the error
                 ' and leaves BConnected as it was.
                 GlobalData.BConnected = True
                 GlobalData.cleanUpDataTable(ApprovedPWAData)
-                DatabaseProjectUniqueID = CType(GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID, Integer)
+                DatabaseProjectUniqueID = GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID
                 'get the ressourconinfo
-                PM = GlobalData.GetDataTable(GlobalData.getPM(CType(GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID, Integer)), "", "Scan_Load")
+                PM = GlobalData.GetDataTable(GlobalData.getPM(GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID), "", "Scan_Load")
 
             Else
 
@@ -666,7 +665,6 @@ Public Class Scan
     Private Function getTotalResourceWork(ByVal task As Microsoft.Office.Interop.MSProject.Task, ByVal type As Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData, ByVal scale As Microsoft.Office.Interop.MSProject.PjTimescaleUnit, ByRef resHours As Double) As Double
         Dim total As Double = 0.0
         Dim curAssignment As Microsoft.Office.Interop.MSProject.Assignment
-        Dim str As String = ""
         Dim value As String = ""
 
         Dim timeScaleCell As Microsoft.Office.Interop.MSProject.TimeScaleValue
@@ -845,8 +843,6 @@ Public Class Scan
             ' it stays 0 and the detail button stays off.
             If CBool(C1FlexGridScan.GetData(e.Row, "Select")) Then
                 btnScanDetai.Enabled = True
-                Dim str As String = ""
-                str = C1FlexGridScan(e.Row, 5)
                 selectedUID = C1FlexGridScan(e.Row, 0)
             End If
         Catch ex As Exception
@@ -1573,8 +1569,6 @@ Public Class Scan
     Private Function getTotalResourceWorkDetail(ByVal idx As Integer, ByVal curAssignment As Microsoft.Office.Interop.MSProject.Assignment, ByVal type As Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData, ByVal scale As Microsoft.Office.Interop.MSProject.PjTimescaleUnit, ByVal curtask As Microsoft.Office.Interop.MSProject.Task) As Double
 
         Dim resHours As Double = 0.0
-        Dim st As String = ""
-        Dim value As String = ""
         Dim aryRow(C1FlexGridDetail.Cols.Count) As Object
         Dim rowINPH As Integer
         Dim Datestr As String
@@ -1618,7 +1612,7 @@ Public Class Scan
             Dim sqlstring As String
             ' The query is bounded by the task's start and finish, not the assignment's, and keyed
             ' by the task's UniqueID looked up from the position in selectedUID.
-            sqlstring = GlobalData.getTimephasedatainMSP(strin, CType(DatabaseProjectUniqueID, Integer), (GlobalData.objmsp.CurrProject.ActiveProject.Tasks(selectedUID).UniqueID), curAssignment.ResourceID, CDate(curtask.Start), CDate(curtask.Finish))
+            sqlstring = GlobalData.getTimephasedatainMSP(strin, DatabaseProjectUniqueID, GlobalData.objmsp.CurrProject.ActiveProject.Tasks(selectedUID).UniqueID, curAssignment.ResourceID, CDate(curtask.Start), CDate(curtask.Finish))
 
             projM = GlobalData.GetDataTable(sqlstring, "scan", "scan")
 
