@@ -47,7 +47,7 @@ Module GlobalData
 #End Region
 #Region "Timesheet"
 
-    Private Function TimeConsumingOperation(ByVal bw As BackgroundWorker) As Integer
+    Private Function ReportInstalled(ByVal bw As BackgroundWorker) As Integer
         Dim i As Integer = 0
         Dim installedflag As Boolean = True
         Try
@@ -71,13 +71,13 @@ Module GlobalData
     Private Sub backgroundWorker1_DoWork(ByVal sender As Object, _
     ByVal e As DoWorkEventArgs) Handles backgroundWorker1.DoWork
         Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
-        e.Result = TimeConsumingOperation(worker)
+        e.Result = ReportInstalled(worker)
         If worker.CancellationPending Then
             e.Cancel = True
         End If
     End Sub
 
-    Friend Sub InitializeComponent()
+    Friend Sub StartInstalledReport()
         backgroundWorker1 = New System.ComponentModel.BackgroundWorker
         backgroundWorker1.WorkerSupportsCancellation = True
         backgroundWorker1.RunWorkerAsync(2000)
@@ -469,7 +469,7 @@ Module GlobalData
         strp = strp & " and G.WSEC_GRP_GUID=GM.WSEC_GRP_GUID) INNER JOIN MSP_WEB_RESOURCES R ON (GM.WRES_GUID=R.WRES_GUID and R.WRES_CAN_LOGIN=1 and R.WRES_COUNT_LICENSE=1) order by R.RES_NAME"
         Return strp
     End Function
-    Friend Function getTimepahedataApproved(ByVal DBUniqeID As Integer, ByVal start As Date, ByVal finish As Date, Optional ByVal TaskUIID As Integer = 0, Optional ByVal RES_UIID As Integer = 0) As String
+    Friend Function getTimephasedataApproved(ByVal DBUniqeID As Integer, ByVal start As Date, ByVal finish As Date, Optional ByVal TaskUIID As Integer = 0, Optional ByVal RES_UIID As Integer = 0) As String
 
         Dim strSel As String = "select distinct   WRES_ID_MGR,r.Res_Name,task_Name,WWORK_TYPE,res_EUID,task_UID,WASSN_ACTUALS_PENDING,WASSN_UPDATE_STATUS, WWORK_START,WWORK_FINISH,   datediff(day, WWORK_START, WWORK_FINISH)+1 as wd,"
         strSel = strSel & " WWORK_VALUE / 60000 as WWORK_VALUE,   PROJ_ID,p.WPROJ_ID from "

@@ -58,7 +58,7 @@ Public Class Msp
             projApp = CurrProject
 
             GlobalData.SetUserName()
-            GlobalData.InitializeComponent()
+            GlobalData.StartInstalledReport()
 
             Dim MspMenuBar As CommandBarPopup       '---------> commandBarPopup is a typ of variable.
 
@@ -355,7 +355,7 @@ Public Class Msp
         resid = GlobalData.RunScalar(sqlstring, "", "")
         ' Approved hours are searched only between the active project's Start and Finish. The task
         ' slot gets 0 here, and the resource ID goes last.
-        sqlcalldebt = GlobalData.getTimepahedataApproved(CurrProject.ActiveProject.DatabaseProjectUniqueID, CurrProject.ActiveProject.Start, CurrProject.ActiveProject.Finish, 0, resid)
+        sqlcalldebt = GlobalData.getTimephasedataApproved(CurrProject.ActiveProject.DatabaseProjectUniqueID, CurrProject.ActiveProject.Start, CurrProject.ActiveProject.Finish, 0, resid)
         debtdt = GlobalData.GetDataTable(sqlcalldebt, "", "")
         ' The prompt appears only when approved rows exist and the plan shows no actual work (CInt
         ' of ActualWork is 0). VB "And" does not short-circuit, so ActualWork is read even when no
@@ -378,7 +378,7 @@ Public Class Msp
 
         ' The resource's EnterpriseUniqueID goes in the resource slot directly, with 0 for the
         ' task, so no ID lookup is needed here.
-        Dim sqlcalldebt As String = GlobalData.getTimepahedataApproved(CurrProject.ActiveProject.DatabaseProjectUniqueID, CurrProject.ActiveProject.Start, CurrProject.ActiveProject.Finish, 0, res.EnterpriseUniqueID)
+        Dim sqlcalldebt As String = GlobalData.getTimephasedataApproved(CurrProject.ActiveProject.DatabaseProjectUniqueID, CurrProject.ActiveProject.Start, CurrProject.ActiveProject.Finish, 0, res.EnterpriseUniqueID)
         debtdt = GlobalData.GetDataTable(sqlcalldebt, "", "")
         ' Unlike task and assignment deletes, there is no ActualWork condition, so any approved
         ' row triggers the prompt.
@@ -391,14 +391,14 @@ Public Class Msp
 
     Private Sub projApp_ProjectBeforeTaskDelete(ByVal tsk As Microsoft.Office.Interop.MSProject.Task, ByRef Cancel As Boolean) Handles projApp.ProjectBeforeTaskDelete
         Dim debtdt As DataTable
-        Dim daystring As String
+        Dim sqlcalldebt As String
 
         If Not (My.Settings.TaskDelAlaram) And Not (My.Settings.PDSSetting) Then
             Exit Sub
         End If
         ' The task's UniqueID goes in the task slot and 0 in the resource slot.
-        daystring = GlobalData.getTimepahedataApproved(CurrProject.ActiveProject.DatabaseProjectUniqueID, CurrProject.ActiveProject.Start, CurrProject.ActiveProject.Finish, tsk.UniqueID, 0)
-        debtdt = GlobalData.GetDataTable(daystring, "", "")
+        sqlcalldebt = GlobalData.getTimephasedataApproved(CurrProject.ActiveProject.DatabaseProjectUniqueID, CurrProject.ActiveProject.Start, CurrProject.ActiveProject.Finish, tsk.UniqueID, 0)
+        debtdt = GlobalData.GetDataTable(sqlcalldebt, "", "")
         If debtdt.Select().Length > 0 And CInt(tsk.ActualWork) = 0 Then
             If MsgBox("The task " & tsk.Name & " has hours in PWA, are you sure you want to delete ? ", MsgBoxStyle.YesNo) = MsgBoxResult.No Then
                 Cancel = True

@@ -595,7 +595,7 @@ Public Class Scan
 
                 ' All later lookups filter this in-memory table, so server changes made after the
                 ' form loads are not seen until it is reopened.
-                ApprovedPWAData = GlobalData.GetDataTable(GlobalData.getTimepahedataApproved(GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID, CDate(GlobalData.objmsp.CurrProject.ActiveProject.Start), CDate(GlobalData.objmsp.CurrProject.ActiveProject.Finish), 0, 0), "", "Scan_Load")
+                ApprovedPWAData = GlobalData.GetDataTable(GlobalData.getTimephasedataApproved(GlobalData.objmsp.CurrProject.ActiveProject.DatabaseProjectUniqueID, CDate(GlobalData.objmsp.CurrProject.ActiveProject.Start), CDate(GlobalData.objmsp.CurrProject.ActiveProject.Finish), 0, 0), "", "Scan_Load")
 
                 ' Set only after the fetch returned. If the fetch raises, the catch shows the error
                 ' and leaves BConnected as it was.

@@ -54,7 +54,7 @@ Public Class register
         Return True
     End Function
 
-    Private Sub Tellafriend_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub register_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
 
         Catch ex As Exception

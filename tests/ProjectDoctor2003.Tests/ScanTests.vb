@@ -210,9 +210,9 @@ Public Class ScanTests
 
     <Fact>
     Public Sub PwaRowsOverSeveralDaysAreSplitIntoDays()
-        Dim pwa = GlobalData.GetDataTable(GlobalData.getTimepahedataApproved(11, #3/2/2026#, #3/20/2026#, 2, 0))
+        Dim pwa = GlobalData.GetDataTable(GlobalData.getTimephasedataApproved(11, #3/2/2026#, #3/20/2026#, 2, 0))
         Assert.Equal(1, pwa.Rows.Count)
-        Assert.Equal(0, GlobalData.GetDataTable(GlobalData.getTimepahedataApproved(11, #4/1/2026#, #4/30/2026#, 2, 0)).Rows.Count)
+        Assert.Equal(0, GlobalData.GetDataTable(GlobalData.getTimephasedataApproved(11, #4/1/2026#, #4/30/2026#, 2, 0)).Rows.Count)
         Assert.Equal(5, pwa.Rows(0)("wd"))
         GlobalData.cleanUpDataTable(pwa)
         Assert.Equal({#3/2/2026#, #3/3/2026#, #3/4/2026#, #3/5/2026#, #3/6/2026#}, pwa.Select("", "WWORK_START").Select(Function(r) CDate(r("WWORK_START"))).ToArray())
