@@ -4,7 +4,7 @@ Imports StandIn
 Imports Xunit
 Imports SettingsForm = ProjectDoctor2003.Settings
 
-''' <summary>The Project Server database as the add-in reads and writes it, and the database settings (J13).</summary>
+''' <summary>The Project Server database as the add-in reads and writes it, and the database settings.</summary>
 Public Class DatabaseTests
 
     ' Every place a rename writes the project's name, for Alpha (PROJ_ID 11).

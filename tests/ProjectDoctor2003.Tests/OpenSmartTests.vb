@@ -2,7 +2,7 @@ Imports System.Linq
 Imports ProjectDoctor2003
 Imports Xunit
 
-''' <summary>Smart Open (J4): the server's projects, their filters, and opening one in Project.</summary>
+''' <summary>Smart Open: the server's projects, their filters, and opening one in Project.</summary>
 Public Class OpenSmartTests
 
     Public Sub New()

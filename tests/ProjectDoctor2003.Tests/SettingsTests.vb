@@ -4,7 +4,7 @@ Imports StandIn
 Imports Xunit
 Imports SettingsForm = ProjectDoctor2003.Settings
 
-''' <summary>Project Server settings (J14), Register (J15) and Tell a Friend (J16).</summary>
+''' <summary>Project Server settings, Register and Tell a Friend.</summary>
 Public Class SettingsTests
 
     Private Const Overwrite As String = "By clicking OK you overwrite your database setting and might get less functionality." & vbCrLf & "Are you sure you want to continiue ?"

@@ -4,7 +4,7 @@ Imports StandIn
 Imports Xunit
 Imports MSProject = Microsoft.Office.Interop.MSProject
 
-''' <summary>Tools: the project manager (J8), the deletion alerts (J9) and renaming a published project (J10).</summary>
+''' <summary>Tools: the project manager, the deletion alerts and renaming a published project.</summary>
 Public Class ToolsTests
 
     Public Sub New()
