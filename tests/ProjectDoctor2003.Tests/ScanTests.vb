@@ -22,6 +22,16 @@ Public Class ScanTests
         Harness.Click(app, "&Scan Project")
         scan = Harness.Window(Of Scan)()
         If run Then Gui.Run(Sub() scan.btnScan.PerformClick())
+        Return ScanGrid()
+    End Function
+
+    ''' <summary>Scan run, Review checked and Scan Detail pressed.</summary>
+    Private Sub OpenReviewDetail()
+        Harness.ClickCell(OpenScan(), ReviewRow, 4)
+        Gui.Run(Sub() scan.btnScanDetai.PerformClick())
+    End Sub
+
+    Private Function ScanGrid() As Grid
         Return CType(Harness.Field(scan, "_C1FlexGridScan"), Grid)
     End Function
 
@@ -76,7 +86,7 @@ Public Class ScanTests
         OpenScan()
         ' Actuals on Thursday, after Review's finish, stay out of its detail.
         StandIn.Store.Execute("INSERT INTO MSP_VIEW_PROJ_ASSN_TP_BY_DAY VALUES (11, 2, '2026-03-12 08:00:00', '2026-03-12 17:00:00', 480000, 480000, 0, 0)")
-        Harness.ClickCell(CType(Harness.Field(scan, "_C1FlexGridScan"), Grid), ReviewRow, 4)
+        Harness.ClickCell(ScanGrid(), ReviewRow, 4)
         ' In a culture whose dates have no leading zeros.
         Gui.Run(Sub()
                     Dim culture = Threading.Thread.CurrentThread.CurrentCulture
@@ -104,9 +114,7 @@ Public Class ScanTests
 
     <Fact>
     Public Sub CopyFromPwaWritesThePwaHoursIntoThePlansActuals()
-        OpenScan()
-        Harness.ClickCell(CType(Harness.Field(scan, "_C1FlexGridScan"), Grid), ReviewRow, 4)
-        Gui.Run(Sub() scan.btnScanDetai.PerformClick())
+        OpenReviewDetail()
         Gui.Answer(Gui.Reply(DialogResult.Yes), Gui.Reply(DialogResult.OK))
         Gui.Run(Sub() scan.btnCopyToact.PerformClick())
         Assert.StartsWith("All hours have been copied from PWA to ACT.", Gui.Messages.Last())
@@ -115,15 +123,13 @@ Public Class ScanTests
         Assert.Equal(480.0, CDbl(review.TimeScaleData(#3/11/2026#, #3/11/2026#, Microsoft.Office.Interop.MSProject.PjAssignmentTimescaledData.pjAssignmentTimescaledActualWork, Microsoft.Office.Interop.MSProject.PjTimescaleUnit.pjTimescaleDays)(1).Value))
         ' Scanning again finds nothing wrong with Review.
         Gui.Run(Sub() scan.btnScan.PerformClick())
-        Assert.Equal("", Note(CType(Harness.Field(scan, "_C1FlexGridScan"), Grid), ReviewRow))
+        Assert.Equal("", Note(ScanGrid(), ReviewRow))
         Assert.Empty(Gui.Unexpected)
     End Sub
 
     <Fact>
     Public Sub ACopyThatFailsDoesNotSayAllWasCopied()
-        OpenScan()
-        Harness.ClickCell(CType(Harness.Field(scan, "_C1FlexGridScan"), Grid), ReviewRow, 4)
-        Gui.Run(Sub() scan.btnScanDetai.PerformClick())
+        OpenReviewDetail()
         ' The plan is closed in Project before the copy.
         Gui.Run(Sub() app.FileClose())
         Gui.Answer(Gui.Reply(DialogResult.Yes), Gui.Reply(DialogResult.OK), Gui.Reply(DialogResult.OK))
@@ -144,7 +150,7 @@ Public Class ScanTests
         scan = Harness.Window(Of Scan)()
         Assert.Equal({True, True, False, False}, {scan.chbaw.Checked, scan.chbawp.Checked, scan.chbaow.Checked, scan.chbaowp.Checked})
         ' Cancel before Scan stops it at the first task, and only that run.
-        Dim grid = CType(Harness.Field(scan, "_C1FlexGridScan"), Grid)
+        Dim grid = ScanGrid()
         Gui.Run(Sub()
                     scan.Cancel_Button.PerformClick()
                     scan.btnScan.PerformClick()
@@ -195,9 +201,7 @@ Public Class ScanTests
 
     <Fact>
     Public Sub HoursLandInTheDayColumnOfTheirWeek()
-        OpenScan()
-        Harness.ClickCell(CType(Harness.Field(scan, "_C1FlexGridScan"), Grid), ReviewRow, 4)
-        Gui.Run(Sub() scan.btnScanDetai.PerformClick())
+        OpenReviewDetail()
         Dim row(15) As Object
         Dim args = New Object() {#3/11/2026#, 450.0, row}
         Assert.Equal(7.5, Harness.CallPrivate(scan, "addHourstoArray", args))
